@@ -1,0 +1,54 @@
+Partial Class frmExportData
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
+    Friend WithEvents btnSync As System.Windows.Forms.Button
+    Friend WithEvents btnClose As System.Windows.Forms.Button
+    Friend WithEvents btnMinimize As System.Windows.Forms.Button
+    Friend WithEvents NotifyIconAPI As System.Windows.Forms.NotifyIcon
+    Friend WithEvents TimerAPI As System.Windows.Forms.Timer
+    Friend WithEvents BackgroundWorker1 As System.ComponentModel.BackgroundWorker
+    Friend WithEvents lblGreen As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents lblRed As System.Windows.Forms.Label
+    Friend WithEvents lblUploadText As System.Windows.Forms.Label
+    Friend WithEvents Gb_AIOCD As System.Windows.Forms.GroupBox
+    Friend WithEvents txt_devIDAI As System.Windows.Forms.TextBox
+    Friend WithEvents lblDevId As System.Windows.Forms.Label
+    Friend WithEvents txt_vendorId As System.Windows.Forms.TextBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents txt_PassAI As System.Windows.Forms.TextBox
+    Friend WithEvents lblPassword As System.Windows.Forms.Label
+    Friend WithEvents txt_UserIdAI As System.Windows.Forms.TextBox
+    Friend WithEvents lblUserId As System.Windows.Forms.Label
+    Friend WithEvents Gb_SettingCtrl As System.Windows.Forms.GroupBox
+    Friend WithEvents btn_exitSettings As System.Windows.Forms.Button
+    Friend WithEvents btn_SaveSettings As System.Windows.Forms.Button
+    Friend WithEvents Gb_Retailio As System.Windows.Forms.GroupBox
+    Friend WithEvents txt_BaseUrlRetailio As System.Windows.Forms.TextBox
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents txt_TokenRetailio As System.Windows.Forms.TextBox
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents txt_VenRetailio As System.Windows.Forms.TextBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents Gb_ZOMEDS As System.Windows.Forms.GroupBox
+    Friend WithEvents txt_ItemUrlZO As System.Windows.Forms.TextBox
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents txt_DistIDZO As System.Windows.Forms.TextBox
+    Friend WithEvents txt_VenZO As System.Windows.Forms.TextBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents txt_ItemTokenZO As System.Windows.Forms.TextBox
+    Friend WithEvents txt_DueTokenZO As System.Windows.Forms.TextBox
+    Friend WithEvents txt_CustTokenZO As System.Windows.Forms.TextBox
+    Friend WithEvents txt_DueUrlZO As System.Windows.Forms.TextBox
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents txt_CustUrlZO As System.Windows.Forms.TextBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents btn_Settings As System.Windows.Forms.Button
+    Friend WithEvents Gb_OG As GroupBox
+    Friend WithEvents txtOGPass As TextBox
+    Friend WithEvents lblOGPass As Label
+    Friend WithEvents txtOGUserId As TextBox
+    Friend WithEvents lblogID As Label
+End Class
