@@ -460,7 +460,7 @@ Partial Public Class frmExportData
             ' Worked example: 5,242,880 bytes formats as "5.00 MB (5242880 bytes)".
             Dim BytesSize As Long = Directory.GetFiles(path, "*", SearchOption.AllDirectories).Sum(Function(fileName) New FileInfo(fileName).Length)
             Dim DirSize As String = String.Format("{0:0.00 MB} ({1} bytes)", BytesSize / Math.Pow(1024, 2), BytesSize)
-            For Each filter In filters
+            For Each filter As String In filters
                 FileList.AddRange(Directory.GetFiles(path, "*" + filter, SearchOption.AllDirectories).ToList())
             Next
             For Each logFile As String In FileList

@@ -1,0 +1,14 @@
+-- T-SQL functions, operators and catalog views that the SQL Server stand-in leaves to PostgreSQL.
+create extension if not exists citext;
+create or replace function isnull(anycompatible, anycompatible) returns anycompatible
+  as 'select coalesce($1, $2)' language sql immutable;
+create or replace function len(text) returns int as 'select length(rtrim($1))' language sql immutable;
+create or replace function getdate() returns timestamp as 'select localtimestamp(3)' language sql stable;
+create operator + (leftarg = text, rightarg = text, function = textcat);
+create schema if not exists sys;
+create or replace view sys.columns as
+  select attrelid::int as object_id, attname::citext as name from pg_attribute where attnum > 0 and not attisdropped;
+create or replace function object_id(text) returns int as $$
+  select oid::int from pg_class
+  where relname = lower(regexp_replace(replace(replace($1, '[', ''), ']', ''), '^.*\.', '')) and relkind in ('r', 'v')
+  limit 1 $$ language sql stable;

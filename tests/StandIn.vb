@@ -1,0 +1,99 @@
+Imports System.Threading
+Imports Npgsql
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Test helpers: a fresh stand-in database and ServerDetail.txt for each test, and the form driven
+''' on a UI thread of its own, as the program runs it.
+''' </summary>
+Public Module StandIn
+    Public Messages As New List(Of String)
+
+    Public Sub ResetDatabase(ByVal lUserType As String)
+        If SharedClass.db.State = ConnectionState.Open Then SharedClass.db.Close()
+        Using lConnection As New NpgsqlConnection("Host=localhost;Username=mirivik;Password=mirivik;Database=postgres;Pooling=false")
+            lConnection.Open()
+            For Each lSql As String In {"drop database if exists miriviktest with (force)", "create database miriviktest template mirivik_template"}
+                Using lCommand As New NpgsqlCommand(lSql, lConnection)
+                    lCommand.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+        File.WriteAllLines(Path.Combine(Application.StartupPath, "ServerDetail.txt"), {"Server=localhost", "Database=miriviktest", "User=mirivik", "Password=mirivik", "UserType=" & lUserType, "Interval=5"})
+        If Directory.Exists(Path.Combine(Application.StartupPath, "ErrLog")) Then Directory.Delete(Path.Combine(Application.StartupPath, "ErrLog"), True)
+        Messages.Clear()
+    End Sub
+
+    ''' <summary>Runs SQL on the test database directly, past the program's stand-in.</summary>
+    Public Function Query(ByVal lSql As String) As DataTable
+        Using lConnection As New NpgsqlConnection("Host=localhost;Username=mirivik;Password=mirivik;Database=miriviktest;Pooling=false")
+            lConnection.Open()
+            Using lCommand As New NpgsqlCommand(lSql, lConnection)
+                Dim lTable As New DataTable
+                lTable.Load(lCommand.ExecuteReader())
+                Return lTable
+            End Using
+        End Using
+    End Function
+
+    Public Function ErrLog(ByVal lFileName As String) As String
+        Dim lPath As String = Path.Combine(Application.StartupPath, "ErrLog", lFileName)
+        Return If(File.Exists(lPath), File.ReadAllText(lPath), Nothing)
+    End Function
+
+    ''' <summary>
+    ''' Shows a new form on an STA thread with WinForms' synchronization context, runs the test's
+    ''' steps on it and disposes it; a message box is recorded in Messages and closed.
+    ''' </summary>
+    Public Sub WithForm(ByVal lSteps As Action(Of frmExportData))
+        Dim lError As Exception = Nothing
+        Dim lThread As New Thread(Sub()
+                                      SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+                                      Dim lCloser As New System.Windows.Forms.Timer With {.Interval = 100}
+                                      AddHandler lCloser.Tick, AddressOf CloseMessageBoxes
+                                      lCloser.Start()
+                                      Dim lForm As New frmExportData
+                                      Try
+                                          lForm.Show()
+                                          Pump(Function() False, 0.5)
+                                          lSteps(lForm)
+                                      Catch ex As Exception
+                                          lError = ex
+                                      Finally
+                                          lCloser.Stop()
+                                          lForm.NotifyIconAPI.Visible = False
+                                          lForm.Dispose()
+                                      End Try
+                                  End Sub)
+        lThread.SetApartmentState(ApartmentState.STA)
+        lThread.Start()
+        lThread.Join()
+        If lError IsNot Nothing Then Throw New Exception(lError.Message, lError)
+    End Sub
+
+    Public Sub Pump(ByVal lUntil As Func(Of Boolean), Optional ByVal lSeconds As Double = 60)
+        Dim lEnd As DateTime = Now.AddSeconds(lSeconds)
+        While Not lUntil() AndAlso Now < lEnd
+            Application.DoEvents()
+            Thread.Sleep(20)
+        End While
+    End Sub
+
+    ''' <summary>Presses Sync and waits for the worker's run to finish.</summary>
+    Public Sub Sync(ByVal lForm As frmExportData)
+        lForm.btnSync.PerformClick()
+        Pump(Function() Not lForm.BackgroundWorker1.IsBusy, 300)
+        Pump(Function() False, 0.3)
+    End Sub
+
+    Private Sub CloseMessageBoxes(sender As Object, e As EventArgs)
+        For Each lForm As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If lForm.GetType.Name.Contains("MessageBox") Then
+                Dim lText = lForm.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Messages.Add(If(lText IsNot Nothing, lText.GetValue(lForm), lForm.Text))
+                lForm.Close()
+            End If
+        Next
+    End Sub
+End Module
