@@ -21,7 +21,9 @@ Public Module StandIn
             Next
         End Using
         File.WriteAllLines(Path.Combine(Application.StartupPath, "ServerDetail.txt"), {"Server=localhost", "Database=miriviktest", "User=mirivik", "Password=mirivik", "UserType=" & lUserType, "Interval=5"})
-        If Directory.Exists(Path.Combine(Application.StartupPath, "ErrLog")) Then Directory.Delete(Path.Combine(Application.StartupPath, "ErrLog"), True)
+        For Each lFolder As String In {"ErrLog", "partnerdata"}
+            If Directory.Exists(Path.Combine(Application.StartupPath, lFolder)) Then Directory.Delete(Path.Combine(Application.StartupPath, lFolder), True)
+        Next
         Messages.Clear()
     End Sub
 
@@ -35,6 +37,13 @@ Public Module StandIn
                 Return lTable
             End Using
         End Using
+    End Function
+
+    ''' <summary>The records the partner stand-in stored for a partner's endpoint.</summary>
+    Public Function Received(ByVal lPartner As String, ByVal lEndpoint As String) As List(Of Newtonsoft.Json.Linq.JObject)
+        Dim lPath As String = Path.Combine(Application.StartupPath, "partnerdata", lPartner, lEndpoint & ".jsonl")
+        If Not File.Exists(lPath) Then Return New List(Of Newtonsoft.Json.Linq.JObject)
+        Return File.ReadAllLines(lPath).Select(Function(l) Newtonsoft.Json.Linq.JObject.Parse(l)).ToList()
     End Function
 
     Public Function ErrLog(ByVal lFileName As String) As String
@@ -80,8 +89,14 @@ Public Module StandIn
         End While
     End Sub
 
-    ''' <summary>Presses Sync and waits for the worker's run to finish.</summary>
+    ''' <summary>
+    ''' Waits for the timer's first run, which enables Sync, then brings the window back from the
+    ''' tray, presses Sync and waits for that run to finish.
+    ''' </summary>
     Public Sub Sync(ByVal lForm As frmExportData)
+        Pump(Function() lForm.btnSync.Enabled AndAlso Not lForm.BackgroundWorker1.IsBusy, 300)
+        lForm.Show()
+        lForm.WindowState = FormWindowState.Normal
         lForm.btnSync.PerformClick()
         Pump(Function() Not lForm.BackgroundWorker1.IsBusy, 300)
         Pump(Function() False, 0.3)

@@ -2,11 +2,16 @@
 # Builds the program and its tests, starts the stand-ins and runs every test under Xvfb.
 set -e
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
+OUT="$ROOT/tests/bin/Debug"
 bash "$ROOT/stubs/sqlserver/start.sh" mirivik_template
+dotnet build "$ROOT/stubs/partners/PartnerStandIn.vbproj" -nologo -v q
 dotnet build "$ROOT/tests/MiriVik.Tests.vbproj" -nologo -v q
-cd "$ROOT/tests/bin/Debug"
+mono "$ROOT/stubs/partners/bin/Debug/PartnerStandIn.exe" 18089 "$ROOT/stubs/partners/accounts.txt" "$OUT/partnerdata" > "$OUT/partners.log" 2>&1 &
+trap "kill $! 2>/dev/null" EXIT
+cd "$OUT"
 set +e
-MONO_IOMAP=all xvfb-run -a -s "-screen 0 1024x768x24" mono xunit.console.exe MiriVik.Tests.dll -noshadow -noappdomain -xml results.xml
+export http_proxy=http://127.0.0.1:18089 no_proxy=localhost,127.0.0.1 MONO_IOMAP=all
+xvfb-run -a -s "-screen 0 1024x768x24" mono xunit.console.exe MiriVik.Tests.dll -noshadow -noappdomain -xml results.xml "$@"
 RC=$?
 python3 - <<'PY'
 import xml.etree.ElementTree as t

@@ -3,6 +3,7 @@
 ' PostgreSQL through Npgsql, after TSqlRewriter has turned the program's T-SQL into PostgreSQL SQL.
 Imports System.Data
 Imports System.Data.Common
+Imports System.Text.RegularExpressions
 Imports Npgsql
 
 Namespace Global.System.Data.OleDb
@@ -140,6 +141,11 @@ Namespace Global.System.Data.OleDb
                     While lReader.Read()
                         Dim lValues(lReader.FieldCount - 1) As Object
                         lReader.GetValues(lValues)
+                        For i As Integer = 0 To lValues.Length - 1
+                            ' SQL Server keeps a decimal's declared scale, so 20.50 stays 20.50.
+                            Dim lScale As Match = Regex.Match(lReader.GetDataTypeName(i), "^numeric\(\d+,(\d+)\)$")
+                            If lScale.Success AndAlso TypeOf lValues(i) Is Decimal Then lValues(i) = Decimal.Parse(CDec(lValues(i)).ToString("F" & lScale.Groups(1).Value, Globalization.CultureInfo.InvariantCulture), Globalization.CultureInfo.InvariantCulture)
+                        Next
                         lTable.Rows.Add(lValues)
                     End While
                     Return lTable

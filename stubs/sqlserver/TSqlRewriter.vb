@@ -32,7 +32,7 @@ Namespace Global.System.Data.OleDb
         Private Shared ReadOnly mLock As New Object
         Private Shared ReadOnly mCache As New Dictionary(Of String, List(Of PgStatement))
         Private Shared mSchemaSpellings As Dictionary(Of String, String)
-        ''' <summary>The column spellings of the tables made by SELECT ... INTO.</summary>
+        ''' <summary>The column spellings of the schema's tables and of those made by SELECT ... INTO.</summary>
         Private Shared ReadOnly mTableSpellings As New Dictionary(Of String, Dictionary(Of String, String))(StringComparer.OrdinalIgnoreCase)
 
         Private ReadOnly mSql As String
@@ -67,12 +67,19 @@ Namespace Global.System.Data.OleDb
             End SyncLock
         End Function
 
+        ''' <summary>
+        ''' The declared spelling of each schema column, per table and (first declaration) overall.
+        ''' </summary>
         Private Shared Sub LoadSchemaSpellings()
             mSchemaSpellings = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
             Using lStream As Stream = GetType(TSqlRewriter).Assembly.GetManifestResourceStream("schema.sql")
-                Dim lSchema As String = New StreamReader(lStream).ReadToEnd()
-                For Each lMatch As Match In Regex.Matches(lSchema, "[(,]\s*([A-Za-z_]\w*)\s+(int|bigint|varchar|numeric|timestamp|date|bit|float8|text)\b", RegexOptions.IgnoreCase)
-                    mSchemaSpellings(lMatch.Groups(1).Value) = lMatch.Groups(1).Value
+                For Each lTable As Match In Regex.Matches(New StreamReader(lStream).ReadToEnd(), "create table (\w+) \(([^;]*)\);", RegexOptions.IgnoreCase)
+                    Dim lColumns As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+                    For Each lMatch As Match In Regex.Matches(lTable.Groups(2).Value, "(?:^|,)\s*(\w+)\s")
+                        lColumns(lMatch.Groups(1).Value) = lMatch.Groups(1).Value
+                        If Not mSchemaSpellings.ContainsKey(lMatch.Groups(1).Value) Then mSchemaSpellings(lMatch.Groups(1).Value) = lMatch.Groups(1).Value
+                    Next
+                    mTableSpellings(lTable.Groups(1).Value) = lColumns
                 Next
             End Using
         End Sub
@@ -98,18 +105,14 @@ Namespace Global.System.Data.OleDb
                     Next
                 End If
             Next
-            Dim lOwn As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
             For Each lColumn In mColumns.Where(Function(t) t.Key >= lStart AndAlso t.Key < lEnd)
-                lOwn(lColumn.Value) = If(mSchemaSpellings.ContainsKey(lColumn.Value), mSchemaSpellings(lColumn.Value), lColumn.Value)
+                If Not lResult.Spellings.ContainsKey(lColumn.Value) Then lResult.Spellings(lColumn.Value) = lColumn.Value
             Next
             For Each lAlias In mAliases.Where(Function(t) t.Key >= lStart AndAlso t.Key < lEnd).OrderByDescending(Function(t) t.Key)
-                lOwn(lAlias.Value) = lAlias.Value
-            Next
-            For Each lPair In lOwn
-                lResult.Spellings(lPair.Key) = lPair.Value
+                lResult.Spellings(lAlias.Value) = lAlias.Value
             Next
             If TypeOf lStatement Is SelectStatement AndAlso CType(lStatement, SelectStatement).Into IsNot Nothing Then
-                mTableSpellings(CType(lStatement, SelectStatement).Into.BaseIdentifier.Value) = lOwn
+                mTableSpellings(CType(lStatement, SelectStatement).Into.BaseIdentifier.Value) = lResult.Spellings
             End If
             Return lResult
         End Function

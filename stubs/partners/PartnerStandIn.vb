@@ -1,0 +1,155 @@
+' Stand-in for the partner web services (and the connectivity check's web site). The program
+' reaches it as its HTTP proxy (http_proxy=http://127.0.0.1:PORT), so every partner host lands here.
+' It checks each call against the account file it is given (Name=Value lines, see accounts.txt),
+' decodes the body as the service would, stores every received record as a JSON line in
+' <data>/<PARTNER>/<endpoint>.jsonl and answers what the program parses.
+' Usage: mono PartnerStandIn.exe PORT ACCOUNTFILE DATAFOLDER
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Threading
+Imports Newtonsoft.Json
+Imports Newtonsoft.Json.Linq
+
+Module PartnerStandIn
+    Private mAccounts As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    Private mDataFolder As String
+    Private ReadOnly mLock As New Object
+
+    Sub Main(ByVal args As String())
+        For Each lLine As String In File.ReadAllLines(args(1))
+            If lLine.Contains("=") AndAlso Not lLine.StartsWith("#") Then mAccounts(lLine.Substring(0, lLine.IndexOf("="))) = lLine.Substring(lLine.IndexOf("=") + 1)
+        Next
+        mDataFolder = args(2)
+        Dim lListener As New TcpListener(IPAddress.Loopback, CInt(args(0)))
+        lListener.Start()
+        Console.WriteLine("Partner stand-in listening on 127.0.0.1:" & args(0))
+        While True
+            Dim lClient As TcpClient = lListener.AcceptTcpClient()
+            ThreadPool.QueueUserWorkItem(AddressOf Serve, lClient)
+        End While
+    End Sub
+
+#Region "HTTP"
+    Private Class Request
+        Public Method As String
+        Public Url As Uri
+        Public Headers As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        Public Body As String = ""
+
+        Public Function Query(ByVal lName As String) As String
+            For Each lPart As String In Url.Query.TrimStart("?"c).Split("&"c)
+                If lPart.StartsWith(lName & "=", StringComparison.OrdinalIgnoreCase) Then Return Uri.UnescapeDataString(lPart.Substring(lName.Length + 1))
+            Next
+            Return Nothing
+        End Function
+
+        Public Function Header(ByVal lName As String) As String
+            Return If(Headers.ContainsKey(lName), Headers(lName), Nothing)
+        End Function
+    End Class
+
+    Private Sub Serve(ByVal lState As Object)
+        Using lClient As TcpClient = lState
+            Dim lStream As NetworkStream = lClient.GetStream()
+            Dim lRequest As New Request
+            Dim lHead As String = ReadHead(lStream)
+            Dim lLines As String() = lHead.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+            lRequest.Method = lLines(0).Split(" "c)(0)
+            For Each lLine As String In lLines.Skip(1)
+                lRequest.Headers(lLine.Substring(0, lLine.IndexOf(":"))) = lLine.Substring(lLine.IndexOf(":") + 1).Trim
+            Next
+            Dim lTarget As String = lLines(0).Split(" "c)(1)
+            lRequest.Url = New Uri(If(lTarget.StartsWith("/"), "http://" & lRequest.Header("Host") & lTarget, lTarget))
+            If If(lRequest.Header("Expect"), "").ToLower = "100-continue" Then WriteText(lStream, "HTTP/1.1 100 Continue" & vbCrLf & vbCrLf)
+            Dim lLength As Integer = CInt(Val(If(lRequest.Header("Content-Length"), "0")))
+            Dim lBody(lLength - 1) As Byte
+            Dim lRead As Integer = 0
+            While lRead < lLength
+                lRead += lStream.Read(lBody, lRead, lLength - lRead)
+            End While
+            lRequest.Body = Encoding.UTF8.GetString(lBody)
+            Dim lStatus As Integer = 200
+            Dim lAnswer As String
+            Try
+                lAnswer = Handle(lRequest, lStatus)
+            Catch ex As Exception
+                lStatus = 400
+                lAnswer = JsonConvert.SerializeObject(New With {.message = ex.Message})
+            End Try
+            Console.WriteLine("{0} {1} -> {2}", lRequest.Method, lRequest.Url, lStatus)
+            Dim lBytes As Byte() = Encoding.UTF8.GetBytes(lAnswer)
+            WriteText(lStream, String.Format("HTTP/1.1 {0} {1}{2}Content-Type: application/json{2}Content-Length: {3}{2}Connection: close{2}{2}", lStatus, If(lStatus < 400, "OK", "Error"), vbCrLf, lBytes.Length))
+            lStream.Write(lBytes, 0, lBytes.Length)
+        End Using
+    End Sub
+
+    Private Function ReadHead(ByVal lStream As NetworkStream) As String
+        Dim lHead As New StringBuilder
+        While Not lHead.ToString.EndsWith(vbCrLf & vbCrLf)
+            Dim b As Integer = lStream.ReadByte()
+            If b < 0 Then Exit While
+            lHead.Append(ChrW(b))
+        End While
+        Return lHead.ToString
+    End Function
+
+    Private Sub WriteText(ByVal lStream As NetworkStream, ByVal lText As String)
+        Dim lBytes As Byte() = Encoding.ASCII.GetBytes(lText)
+        lStream.Write(lBytes, 0, lBytes.Length)
+    End Sub
+#End Region
+
+#Region "Services"
+    ''' <summary>Finds the service by host and path, checks the caller and stores what it sent.</summary>
+    Private Function Handle(ByVal r As Request, ByRef lStatus As Integer) As String
+        Dim lPath As String = r.Url.AbsolutePath
+        If r.Url.Host = "www.google.com" Then Return "{}"
+        If lPath.EndsWith("/api/integrations/distributor-integration/updateData") Then
+            If r.Header("Authorization") <> "Bearer " & Account("RETAILIO.Token") Then Return Refuse(lStatus)
+            Return Received("RETAILIO", r.Query("type"), Json(r.Body)("data"))
+        End If
+        If r.Body.StartsWith("did=") Then
+            Dim lForm As Dictionary(Of String, String) = Form(r.Body)
+            Dim lField As String = lForm.Keys.First(Function(k) k <> "did")
+            If lForm("did") <> Account("ZOMEDS.did") OrElse r.Header("Authorization") <> Account("ZOMEDS." & lField) Then Return Refuse(lStatus)
+            Return Received("ZOMEDS", lField, CType(Json(lForm(lField)).First, JProperty).Value)
+        End If
+        lStatus = 404
+        Return "{""message"":""Not found""}"
+    End Function
+
+    ''' <summary>Parses JSON keeping each number's decimal places, as they were sent.</summary>
+    Private Function Json(ByVal lText As String) As JToken
+        Return JsonConvert.DeserializeObject(Of JToken)(lText, New JsonSerializerSettings With {.FloatParseHandling = FloatParseHandling.Decimal})
+    End Function
+
+    Private Function Account(ByVal lName As String) As String
+        Return If(mAccounts.ContainsKey(lName), mAccounts(lName), ChrW(0))
+    End Function
+
+    Private Function Refuse(ByRef lStatus As Integer) As String
+        lStatus = 401
+        Return "{""message"":""Unauthorized""}"
+    End Function
+
+    ''' <summary>An unencoded form body: fields split at '&', each at its first '='.</summary>
+    Private Function Form(ByVal lBody As String) As Dictionary(Of String, String)
+        Dim lFields As New Dictionary(Of String, String)
+        For Each lPart As String In lBody.Split("&"c)
+            lFields(lPart.Substring(0, lPart.IndexOf("="))) = lPart.Substring(lPart.IndexOf("=") + 1)
+        Next
+        Return lFields
+    End Function
+
+    ''' <summary>Appends each record to the partner's endpoint file and answers with the count.</summary>
+    Private Function Received(ByVal lPartner As String, ByVal lEndpoint As String, ByVal lRecords As JToken) As String
+        Dim lList As List(Of JToken) = If(TypeOf lRecords Is JArray, lRecords.ToList(), New List(Of JToken) From {lRecords})
+        SyncLock mLock
+            Directory.CreateDirectory(Path.Combine(mDataFolder, lPartner))
+            File.AppendAllLines(Path.Combine(mDataFolder, lPartner, lEndpoint & ".jsonl"), lList.Select(Function(t) t.ToString(Formatting.None)))
+        End SyncLock
+        Return JsonConvert.SerializeObject(New With {.success = True, .received = lList.Count})
+    End Function
+#End Region
+End Module

@@ -1,0 +1,42 @@
+''' <summary>The RETAILIO job: retailers and products reach the service once, changes again.</summary>
+Public Class RetailioTests
+    Private Sub Seed()
+        ResetDatabase("RETAILIO")
+        Query("insert into tpsettings (tpname, token, authtoken, mapby, admindbname, stocklessper) values ('RETAILIO', 'retailio-token', 'http://retailio.test', 'N', '', 0)")
+        Query("insert into acm (code, slcd, name, email, address, address1, contactperson1, contact1mobile, dlno, status, maxosamt) values " &
+              "(1, 'CL', 'Apex Pharma', 'apex@x.in', 'Main Rd', 'Pune', 'Ravi', '900', 'DL1', '', 0), (2, 'CL', 'Blue Med', '', '', '', '', '', 'DL2', '*', 0), (3, 'SU', 'Supplier', '', '', '', '', '', '', '', 0)")
+        Query("insert into acmextra (code, slcd, city, pin) values (1, 'CL', 'Pune', '411001')")
+        Query("insert into company (code, name) values (7, 'Cipla')")
+        Query("insert into master (code, slcd, name) values (9, 'IC', 'Tablet')")
+        Query("insert into item (code, name, compcode, itemcat, pack, hsncode, mrp, srate, clqty, sscm1, sscm2, status, maxinvqty) values " &
+              "(11, 'Paracip 500', 7, 9, '10s', '3004', 20.5, 15, 40, 10, 1, '', -2), (12, 'Azee 250', 7, 9, '6s', '3004', 99, 80, 5, 0, 0, '#BAN', 3)")
+    End Sub
+
+    <Fact>
+    Public Sub Sync_SendsRetailersAndProductsOnceAndChangedStockAgain()
+        Seed()
+        WithForm(Sub(f)
+                     Sync(f)
+                     Dim lRetailers = Received("RETAILIO", "retailer")
+                     Assert.Equal({"1", "2"}, lRetailers.Select(Function(r) CStr(r("distributorRetailerCode"))))
+                     Assert.Equal("Apex Pharma", CStr(lRetailers(0)("name")))
+                     Assert.Equal("apex@x.in", CStr(lRetailers(0)("EMail")))
+                     Assert.Equal("Main Rd, Pune - 411001", CStr(lRetailers(0)("addressText")))
+                     Assert.False(CBool(lRetailers(1)("isActive")))
+                     Dim lProducts = Received("RETAILIO", "product")
+                     Assert.Equal({"11", "12"}, lProducts.Select(Function(r) CStr(r("distributorItemCode"))))
+                     Assert.Equal("10.00+1.00", CStr(lProducts(0)("scheme")))
+                     Assert.Equal(40, CInt(lProducts(0)("stock")))
+                     Assert.Equal(20.5D, CDec(lProducts(0)("mrp")))
+                     Assert.Equal(2, CInt(lProducts(0)("minSaleQty")))
+                     Assert.False(CBool(lProducts(1)("isActive")))
+                     Assert.Equal("R|R|", String.Join("|", Query("select syncmark from acm order by code").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)))
+                     Assert.Equal("40.00|5.00", String.Join("|", Query("select qtyretailio from itemapisync order by itemc").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)))
+
+                     Query("update item set clqty = 35 where code = 11")
+                     Sync(f)
+                     Assert.Equal(2, Received("RETAILIO", "retailer").Count)
+                     Assert.Equal({"11", "12", "11"}, Received("RETAILIO", "product").Select(Function(r) CStr(r("distributorItemCode"))))
+                 End Sub)
+    End Sub
+End Class
