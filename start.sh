@@ -1,10 +1,17 @@
 #!/bin/bash
 # Starts MiriVik here with its stand-ins: PostgreSQL behind the SQL Server stand-in (database
-# mirivik, user mirivik, password mirivik on localhost). Under Xvfb when there is no display.
+# mirivik, user mirivik, password mirivik on localhost), the partner stand-in as the HTTP proxy on
+# 127.0.0.1:8089 and the FTP server on 127.0.0.1:2121. Under Xvfb when there is no display.
 set -e
 ROOT=$(cd "$(dirname "$0")" && pwd)
+DATA="$ROOT/stubs/partners/data"
 bash "$ROOT/stubs/sqlserver/start.sh" mirivik
+dotnet build "$ROOT/stubs/partners/PartnerStandIn.vbproj" -nologo -v q
 dotnet build "$ROOT/src/MiriVik.vbproj" -nologo -v q
-export MONO_IOMAP=all
-if [ -n "$DISPLAY" ]; then exec mono "$ROOT/src/bin/Debug/MiriVik.exe"; fi
-exec xvfb-run -a -s "-screen 0 1024x768x24" mono "$ROOT/src/bin/Debug/MiriVik.exe"
+mono "$ROOT/stubs/partners/bin/Debug/PartnerStandIn.exe" 8089 "$ROOT/stubs/partners/accounts.txt" "$DATA" > "$ROOT/stubs/partners/partners.log" 2>&1 &
+PIDS=$!
+mkdir -p "$DATA/ftp/Stock" "$DATA/ftp/Item" "$DATA/ftp/Price" "$DATA/ftp/Member"
+/usr/bin/python3 -m pyftpdlib -i 127.0.0.1 -p 2121 -u medsmart -P medsmart-pass -w -d "$DATA/ftp" > "$ROOT/stubs/partners/ftp.log" 2>&1 &
+trap "kill $PIDS $! 2>/dev/null" EXIT
+export MONO_IOMAP=all http_proxy=http://127.0.0.1:8089 no_proxy=localhost,127.0.0.1
+if [ -n "$DISPLAY" ]; then mono "$ROOT/src/bin/Debug/MiriVik.exe"; else xvfb-run -a -s "-screen 0 1024x768x24" mono "$ROOT/src/bin/Debug/MiriVik.exe"; fi

@@ -40,3 +40,19 @@ Public Class RetailioTests
                  End Sub)
     End Sub
 End Class
+
+''' <summary>A refused token: the code's Errlog is written and nothing is marked.</summary>
+Public Class RefusedTokenTests
+    <Fact>
+    Public Sub Sync_WithRefusedTokenLogsAndMarksNothing()
+        ResetDatabase("RETAILIO")
+        Query("insert into tpsettings (tpname, token, authtoken, mapby) values ('RETAILIO', 'wrong-token', 'http://retailio.test', 'N')")
+        Query("insert into acm (code, slcd, name) values (1, 'CL', 'Apex')")
+        Query("insert into item (code, name, clqty) values (11, 'Paracip', 40)")
+        WithForm(Sub(f) Sync(f))
+        Assert.Contains("Unauthorized", ErrLog("ErrlogRETAILIO_Cust3_401.txt"))
+        Assert.NotNull(ErrLog("ErrlogRETAILIO_Item3_401.txt"))
+        Assert.Equal("", Query("select isnull(syncmark, '') from acm").Rows(0)(0))
+        Assert.True(IsDBNull(Query("select qtyretailio from itemapisync").Rows(0)(0)))
+    End Sub
+End Class

@@ -51,33 +51,46 @@ Public Module StandIn
         Return If(File.Exists(lPath), File.ReadAllText(lPath), Nothing)
     End Function
 
+    Private ReadOnly mUiWork As New Concurrent.BlockingCollection(Of Action)
+    Private mUiThread As Thread
+
     ''' <summary>
-    ''' Shows a new form on an STA thread with WinForms' synchronization context, runs the test's
-    ''' steps on it and disposes it; a message box is recorded in Messages and closed.
+    ''' Shows a new form on the tests' one UI thread (an STA thread with WinForms' synchronization
+    ''' context, as the program's), runs the test's steps on it and disposes it; a message box is
+    ''' recorded in Messages and closed.
     ''' </summary>
     Public Sub WithForm(ByVal lSteps As Action(Of frmExportData))
+        If mUiThread Is Nothing Then
+            mUiThread = New Thread(Sub()
+                                       SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+                                       For Each lWork As Action In mUiWork.GetConsumingEnumerable()
+                                           lWork()
+                                       Next
+                                   End Sub) With {.IsBackground = True}
+            mUiThread.SetApartmentState(ApartmentState.STA)
+            mUiThread.Start()
+        End If
         Dim lError As Exception = Nothing
-        Dim lThread As New Thread(Sub()
-                                      SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
-                                      Dim lCloser As New System.Windows.Forms.Timer With {.Interval = 100}
-                                      AddHandler lCloser.Tick, AddressOf CloseMessageBoxes
-                                      lCloser.Start()
-                                      Dim lForm As New frmExportData
-                                      Try
-                                          lForm.Show()
-                                          Pump(Function() False, 0.5)
-                                          lSteps(lForm)
-                                      Catch ex As Exception
-                                          lError = ex
-                                      Finally
-                                          lCloser.Stop()
-                                          lForm.NotifyIconAPI.Visible = False
-                                          lForm.Dispose()
-                                      End Try
-                                  End Sub)
-        lThread.SetApartmentState(ApartmentState.STA)
-        lThread.Start()
-        lThread.Join()
+        Dim lDone As New ManualResetEvent(False)
+        mUiWork.Add(Sub()
+                        Dim lCloser As New System.Windows.Forms.Timer With {.Interval = 100}
+                        AddHandler lCloser.Tick, AddressOf CloseMessageBoxes
+                        lCloser.Start()
+                        Dim lForm As New frmExportData
+                        Try
+                            lForm.Show()
+                            Pump(Function() False, 0.5)
+                            lSteps(lForm)
+                        Catch ex As Exception
+                            lError = ex
+                        Finally
+                            lCloser.Stop()
+                            lForm.NotifyIconAPI.Visible = False
+                            lForm.Dispose()
+                            lDone.Set()
+                        End Try
+                    End Sub)
+        lDone.WaitOne()
         If lError IsNot Nothing Then Throw New Exception(lError.Message, lError)
     End Sub
 

@@ -10,6 +10,7 @@ mono "$ROOT/stubs/partners/bin/Debug/PartnerStandIn.exe" 18089 "$ROOT/stubs/part
 trap "kill $! 2>/dev/null" EXIT
 cd "$OUT"
 set +e
+rm -f results.xml
 export http_proxy=http://127.0.0.1:18089 no_proxy=localhost,127.0.0.1 MONO_IOMAP=all
 xvfb-run -a -s "-screen 0 1024x768x24" mono xunit.console.exe MiriVik.Tests.dll -noshadow -noappdomain -xml results.xml "$@"
 RC=$?

@@ -51,7 +51,7 @@ Namespace Global.System.Data.OleDb
                     If mSchemaSpellings Is Nothing Then LoadSchemaSpellings()
                     Dim lErrors As IList(Of ParseError) = Nothing
                     Dim lScript As TSqlFragment = New TSql150Parser(True).Parse(New StringReader(lSql), lErrors)
-                    If lErrors.Count > 0 Then Throw New InvalidOperationException("Incorrect syntax near '" & lErrors(0).Message & "' (line " & lErrors(0).Line & ").")
+                    If lErrors.Count > 0 Then Throw New InvalidOperationException(lErrors(0).Message & " (line " & lErrors(0).Line & ")")
                     Dim lRewriter As New TSqlRewriter(lSql)
                     lScript.Accept(lRewriter)
                     lRewriter.EditTokens(lScript.ScriptTokenStream)
