@@ -3,7 +3,7 @@
 set -e
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
 OUT="$ROOT/tests/bin/Debug"
-bash "$ROOT/stubs/sqlserver/start.sh" mirivik_template
+bash "$ROOT/stubs/sqlserver/start.sh" mirivik_template fresh
 dotnet build "$ROOT/stubs/partners/PartnerStandIn.vbproj" -nologo -v q
 dotnet build "$ROOT/tests/MiriVik.Tests.vbproj" -nologo -v q
 mono "$ROOT/stubs/partners/bin/Debug/PartnerStandIn.exe" 18089 "$ROOT/stubs/partners/accounts.txt" "$OUT/partnerdata" > "$OUT/partners.log" 2>&1 &

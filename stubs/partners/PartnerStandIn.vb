@@ -109,6 +109,10 @@ Module PartnerStandIn
             If r.Header("Authorization") <> "Bearer " & Account("RETAILIO.Token") Then Return Refuse(lStatus)
             Return Received("RETAILIO", r.Query("type"), Json(r.Body)("data"))
         End If
+        If lPath.StartsWith("/api/SmartUploads/") Then
+            If r.Query("DeveloperID") <> Account("AIOCD.DeveloperID") OrElse r.Query("UserID") <> Account("AIOCD.UserID") OrElse r.Query("Password") <> Account("AIOCD.Password") Then Return Refuse(lStatus)
+            Return Received("AIOCD", lPath.Substring(18), Rows(Inflate(Convert.FromBase64String(Json(r.Body)("Content").ToString))))
+        End If
         If r.Body.StartsWith("did=") Then
             Dim lForm As Dictionary(Of String, String) = Form(r.Body)
             Dim lField As String = lForm.Keys.First(Function(k) k <> "did")
@@ -131,6 +135,26 @@ Module PartnerStandIn
     Private Function Refuse(ByRef lStatus As Integer) As String
         lStatus = 401
         Return "{""message"":""Unauthorized""}"
+    End Function
+
+    ''' <summary>Raw deflate data, as AIOCD's bodies carry it, inflated to ASCII text.</summary>
+    Private Function Inflate(ByVal lData As Byte()) As String
+        Using lStream As New Compression.DeflateStream(New MemoryStream(lData), Compression.CompressionMode.Decompress), lText As New MemoryStream
+            lStream.CopyTo(lText)
+            Return Encoding.ASCII.GetString(lText.ToArray())
+        End Using
+    End Function
+
+    ''' <summary>'|' separated lines under a header line, as records keyed by the header.</summary>
+    Private Function Rows(ByVal lText As String) As JArray
+        Dim lLines As String() = lText.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+        Dim lHeader As String() = lLines(0).Split("|"c)
+        Dim lRows As New JArray
+        For Each lLine As String In lLines.Skip(1)
+            Dim lFields As String() = lLine.Split("|"c)
+            lRows.Add(New JObject(lHeader.Select(Function(h, i) New JProperty(h, lFields(i)))))
+        Next
+        Return lRows
     End Function
 
     ''' <summary>An unencoded form body: fields split at '&', each at its first '='.</summary>

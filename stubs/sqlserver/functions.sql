@@ -12,3 +12,6 @@ create or replace function object_id(text) returns int as $$
   select oid::int from pg_class
   where relname = lower(regexp_replace(replace(replace($1, '[', ''), ']', ''), '^.*\.', '')) and relkind in ('r', 'v')
   limit 1 $$ language sql stable;
+-- SQL Server compares text with numbers by converting the text, as in "code > 5" on a text code.
+create cast (varchar as int) with inout as implicit;
+create cast (text as int) with inout as implicit;
