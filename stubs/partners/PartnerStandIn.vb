@@ -113,6 +113,16 @@ Module PartnerStandIn
             If r.Query("DeveloperID") <> Account("AIOCD.DeveloperID") OrElse r.Query("UserID") <> Account("AIOCD.UserID") OrElse r.Query("Password") <> Account("AIOCD.Password") Then Return Refuse(lStatus)
             Return Received("AIOCD", lPath.Substring(18), Rows(Inflate(Convert.FromBase64String(Json(r.Body)("Content").ToString))))
         End If
+        If lPath.EndsWith("/auth/local") Then
+            Dim lLogin As JToken = Json(r.Body)
+            If lLogin("email").ToString <> Account("OG.Email") OrElse lLogin("password").ToString <> Account("OG.Password") Then Return Refuse(lStatus)
+            Return JsonConvert.SerializeObject(New With {.token = Issue("OG")})
+        End If
+        If lPath.Contains("/api/usermasters/me") OrElse lPath.Contains("/api/ERP_Services/") Then
+            If r.Header("Authorization") <> "Bearer " & Issued("OG") Then Return Refuse(lStatus)
+            If lPath.Contains("/api/usermasters/me") Then Return "{""ClientID"":" & Account("OG.ClientID") & "}"
+            Return Received("OG", lPath.Substring(lPath.LastIndexOf("/") + 1), Records(Json(r.Body)))
+        End If
         If r.Body.StartsWith("did=") Then
             Dim lForm As Dictionary(Of String, String) = Form(r.Body)
             Dim lField As String = lForm.Keys.First(Function(k) k <> "did")
@@ -126,6 +136,26 @@ Module PartnerStandIn
     ''' <summary>Parses JSON keeping each number's decimal places, as they were sent.</summary>
     Private Function Json(ByVal lText As String) As JToken
         Return JsonConvert.DeserializeObject(Of JToken)(lText, New JsonSerializerSettings With {.FloatParseHandling = FloatParseHandling.Decimal})
+    End Function
+
+    ''' <summary>A new token for the partner's account; only the latest one is honoured.</summary>
+    Private Function Issue(ByVal lPartner As String) As String
+        SyncLock mLock
+            mAccounts(lPartner & ".IssuedToken") = lPartner.ToLower & "-" & Guid.NewGuid.ToString("N")
+            Return mAccounts(lPartner & ".IssuedToken")
+        End SyncLock
+    End Function
+
+    Private Function Issued(ByVal lPartner As String) As String
+        SyncLock mLock
+            Return Account(lPartner & ".IssuedToken")
+        End SyncLock
+    End Function
+
+    ''' <summary>The records of a body: the array itself, or the object's first array.</summary>
+    Private Function Records(ByVal lBody As JToken) As JToken
+        If TypeOf lBody Is JArray Then Return lBody
+        Return CType(lBody, JObject).Properties.First(Function(p) TypeOf p.Value Is JArray).Value
     End Function
 
     Private Function Account(ByVal lName As String) As String

@@ -170,6 +170,8 @@ Namespace Global.System.Data.OleDb
                 Dim lToken As TSqlParserToken = lTokens(lCode(n))
                 If lToken.TokenType = TSqlTokenType.QuotedIdentifier AndAlso lToken.Text.StartsWith("[") Then
                     Dim lName As String = lToken.Text.Substring(1, lToken.Text.Length - 2)
+                    ' as[Scheme] must not become asScheme.
+                    If lToken.Offset > 0 AndAlso Char.IsLetterOrDigit(mSql(lToken.Offset - 1)) Then lName = " " & lName
                     AddEdit(lToken.Offset, lToken.Text.Length, Function() lName)
                 ElseIf lToken.TokenType = TSqlTokenType.UnicodeStringLiteral Then
                     Dim lLiteral As String = lToken.Text.Substring(1)
@@ -229,6 +231,10 @@ Namespace Global.System.Data.OleDb
         End Sub
 
         Public Overrides Sub Visit(ByVal node As FunctionCall)
+            ' isnull(x, 0) takes x's type, as in SQL Server, when the 0 is an untyped literal.
+            If node.FunctionName.Value.ToLower = "isnull" AndAlso node.Parameters.Count = 2 AndAlso (TypeOf node.Parameters(1) Is IntegerLiteral OrElse TypeOf node.Parameters(1) Is NumericLiteral) Then
+                AddEdit(node.Parameters(1), Function() "'" & CType(node.Parameters(1), Literal).Value & "'")
+            End If
             If node.FunctionName.Value.ToLower = "datediff" AndAlso node.Parameters.Count = 3 Then
                 AddEdit(node, Function() "(cast(" & Render(node.Parameters(2)) & " as date) - cast(" & Render(node.Parameters(1)) & " as date))")
             End If

@@ -15,3 +15,6 @@ create or replace function object_id(text) returns int as $$
 -- SQL Server compares text with numbers by converting the text, as in "code > 5" on a text code.
 create cast (varchar as int) with inout as implicit;
 create cast (text as int) with inout as implicit;
+-- isnull(datetime, '') gives SQL Server's zero date, 1900-01-01.
+create or replace function isnull(timestamp, text) returns timestamp
+  as $$ select coalesce($1, case when $2 = '' then timestamp '1900-01-01' else $2::timestamp end) $$ language sql stable;
