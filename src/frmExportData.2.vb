@@ -330,7 +330,7 @@ Partial Public Class frmExportData
         ' the tray.
         If Gb_AIOCD.Visible = False AndAlso Gb_Retailio.Visible = False AndAlso Gb_WantedNote.Visible = False AndAlso
            Gb_ZOMEDS.Visible = False AndAlso Gb_MedsMart.Visible = False AndAlso Gb_OG.Visible =
-           False AndAlso Gb_PHR.Visible = False AndAlso GB_Keimed.Visible = False And Gb_PROMPT.Visible =
+           False AndAlso Gb_PHR.Visible = False AndAlso Gb_MEDIB.Visible = False AndAlso GB_Keimed.Visible = False And Gb_PROMPT.Visible =
             False And Gb_Medley.Visible = False Then
             Me.WindowState = FormWindowState.Minimized
             Me.frmExportData_Resize(sender, e)

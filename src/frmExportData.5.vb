@@ -209,7 +209,7 @@ Partial Public Class frmExportData
                 ' UserID and storeid are fixed literals for this platform. The domain URL is
                 ' stored in WebSync, not Token.
                 sqlstr = "insert into tpsettings(TPName,UserID,storeid,Token,AuthToken,WebSync,MapBy) " & _
-                        " values('MEDIBOX','Medibox','STOCKIST','" & txtMEDIBToken.Text.Trim.Replace("'", "''") & "','" & txtMEDIBAuthToken.Text.Trim.Replace("'", "''") & "','" & txt_MEDIBURL.Text.Trim.Replace("'", "''") & "','N')"
+                        " values('MEDIB','Medibox','STOCKIST','" & txtMEDIBToken.Text.Trim.Replace("'", "''") & "','" & txtMEDIBAuthToken.Text.Trim.Replace("'", "''") & "','" & txt_MEDIBURL.Text.Trim.Replace("'", "''") & "','N')"
 
             ElseIf Gb_WantedNote.Visible = True Then
 

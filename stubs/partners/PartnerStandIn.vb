@@ -123,6 +123,19 @@ Module PartnerStandIn
             If lPath.Contains("/api/usermasters/me") Then Return "{""ClientID"":" & Account("OG.ClientID") & "}"
             Return Received("OG", lPath.Substring(lPath.LastIndexOf("/") + 1), Records(Json(r.Body)))
         End If
+        If r.Header("BILLINGSOFTWAREAPIKEY") IsNot Nothing Then
+            If r.Header("BILLINGSOFTWAREAPIKEY") <> Account("PHR.Token") OrElse r.Header("DISTRIBUTORAPIKEY") <> Account("PHR.ApiKey") Then
+                lStatus = 401
+                Return "{""StatusCode"":401,""Message"":""Unauthorized""}"
+            End If
+            Dim lCount As Integer = Records(Json(r.Body)).Count
+            Received("PHR", lPath.Substring(lPath.LastIndexOf("/") + 1), Records(Json(r.Body)))
+            Return "{""StatusCode"":200,""Message"":""" & lCount & " records received""}"
+        End If
+        If lPath.EndsWith("/productInventory") Then
+            If r.Header("x-auth-token") <> Account("MEDIB.AuthToken") Then Return Refuse(lStatus)
+            Return Received("MEDIB", "productInventory", Records(Json(r.Body)))
+        End If
         If r.Body.StartsWith("did=") Then
             Dim lForm As Dictionary(Of String, String) = Form(r.Body)
             Dim lField As String = lForm.Keys.First(Function(k) k <> "did")

@@ -234,6 +234,8 @@ Namespace Global.System.Data.OleDb
             ' isnull(x, 0) takes x's type, as in SQL Server, when the 0 is an untyped literal.
             If node.FunctionName.Value.ToLower = "isnull" AndAlso node.Parameters.Count = 2 AndAlso (TypeOf node.Parameters(1) Is IntegerLiteral OrElse TypeOf node.Parameters(1) Is NumericLiteral) Then
                 AddEdit(node.Parameters(1), Function() "'" & CType(node.Parameters(1), Literal).Value & "'")
+            ElseIf node.FunctionName.Value.ToLower = "isnull" AndAlso node.Parameters.Count = 2 AndAlso TypeOf node.Parameters(1) Is StringLiteral AndAlso CType(node.Parameters(1), StringLiteral).Value = "" Then
+                AddEdit(node, Function() "isnull_blank(" & Render(node.Parameters(0)) & ")")
             End If
             If node.FunctionName.Value.ToLower = "datediff" AndAlso node.Parameters.Count = 3 Then
                 AddEdit(node, Function() "(cast(" & Render(node.Parameters(2)) & " as date) - cast(" & Render(node.Parameters(1)) & " as date))")

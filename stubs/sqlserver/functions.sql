@@ -15,6 +15,11 @@ create or replace function object_id(text) returns int as $$
 -- SQL Server compares text with numbers by converting the text, as in "code > 5" on a text code.
 create cast (varchar as int) with inout as implicit;
 create cast (text as int) with inout as implicit;
--- isnull(datetime, '') gives SQL Server's zero date, 1900-01-01.
-create or replace function isnull(timestamp, text) returns timestamp
-  as $$ select coalesce($1, case when $2 = '' then timestamp '1900-01-01' else $2::timestamp end) $$ language sql stable;
+-- isnull(x, '') gives SQL Server's conversion of '' to x's type: 0, the zero date 1900-01-01, or ''.
+create or replace function isnull_blank(v anyelement) returns anyelement as $$
+begin
+  if v is not null then return v; end if;
+  if pg_typeof(v) in ('integer'::regtype, 'bigint'::regtype, 'numeric'::regtype, 'double precision'::regtype) then return '0'; end if;
+  if pg_typeof(v) = 'timestamp'::regtype then return '1900-01-01'; end if;
+  return '';
+end $$ language plpgsql immutable;

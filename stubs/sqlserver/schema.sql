@@ -1,6 +1,7 @@
 -- Stand-in ERP database (SQL Server's tables, as PostgreSQL tables) for the SQL Server stand-in.
 -- Names are unquoted, so PostgreSQL folds them; the spelling here is what the stand-in returns
--- as result column names, as SQL Server returns the declared spelling.
+-- as result column names, as SQL Server returns the declared spelling. PorderCount.OrdNo is text, so
+-- that "case when ordtype='PHR' then ordno else '' end" stays valid.
 create table acm (code int, slcd varchar(2), SyncMark varchar(50), Name varchar(100), TrimName varchar(100),
   Altercode varchar(50), address varchar(200), Address1 varchar(200), Address2 varchar(200), address3 varchar(200),
   StateCode varchar(10), Mobile varchar(50), telephone varchar(50), telephone1 varchar(50), EMail varchar(100),
@@ -19,7 +20,7 @@ create table Billost (Acno int, Vno int, sman int, Area int, Route int, slcd var
   OsAmtKEIMD numeric(18,2), OSAmtRETAILIO numeric(18,2));
 create table Salepurchase1 (Vno int, NoOfItem int, Vdt timestamp, Vtyp varchar(2), GSTVno varchar(50), OrdNo varchar(50),
   Amt numeric(18,2), disamtit numeric(18,2), Amt01 numeric(18,2), Hsamt numeric(18,2), Taxamt numeric(18,2));
-create table PorderCount (OrdNo int, PurVno int, OrdType varchar(10), CustOrdNo varchar(50), Remarks varchar(200),
+create table PorderCount (OrdNo varchar(20), PurVno int, OrdType varchar(10), CustOrdNo varchar(50), Remarks varchar(200),
   PurVtype varchar(2), PurVdt timestamp, amt numeric(18,2));
 create table item (code int, Compcode int, ItemCat int, SBU int, Saltcode int, saltcode1 int, saltcode2 int,
   saltcode3 int, saltcode4 int, saltcode5 int, Name varchar(100), Compname varchar(100), Pack varchar(50),
