@@ -47,7 +47,7 @@ Public Class PhrMedibTests
                      Sync(f)
                  End Sub)
         Dim lProduct = Assert.Single(Received("MEDIB", "productInventory"))
-        Assert.Equal("11|Paracip|40|10.00+1.00|20.5|Tablet|3004", String.Join("|", {"Code", "Name", "Qty", "Scheme", "Mrp", "Category", "HSNCode"}.Select(Function(k) lProduct(k).ToString)))
+        Assert.Equal("11|Paracip|40.00|10.00+1.00|20.50|Tablet|3004", String.Join("|", {"Code", "Name", "Qty", "Scheme", "Mrp", "Category", "HSNCode"}.Select(Function(k) lProduct(k).ToString)))
         Assert.Equal(40D, CDec(Query("select qtymedib from itemapisync").Rows(0)(0)))
     End Sub
 End Class
