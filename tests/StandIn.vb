@@ -43,7 +43,7 @@ Public Module StandIn
     Public Function Received(ByVal lPartner As String, ByVal lEndpoint As String) As List(Of Newtonsoft.Json.Linq.JObject)
         Dim lPath As String = Path.Combine(Application.StartupPath, "partnerdata", lPartner, lEndpoint & ".jsonl")
         If Not File.Exists(lPath) Then Return New List(Of Newtonsoft.Json.Linq.JObject)
-        Return File.ReadAllLines(lPath).Select(Function(l) Newtonsoft.Json.JsonConvert.DeserializeObject(Of Newtonsoft.Json.Linq.JObject)(l, New Newtonsoft.Json.JsonSerializerSettings With {.FloatParseHandling = Newtonsoft.Json.FloatParseHandling.Decimal})).ToList()
+        Return File.ReadAllLines(lPath).Select(Function(l) Newtonsoft.Json.JsonConvert.DeserializeObject(Of Newtonsoft.Json.Linq.JObject)(l, New Newtonsoft.Json.JsonSerializerSettings With {.FloatParseHandling = Newtonsoft.Json.FloatParseHandling.Decimal, .DateParseHandling = Newtonsoft.Json.DateParseHandling.None})).ToList()
     End Function
 
     Public Function ErrLog(ByVal lFileName As String) As String

@@ -136,6 +136,18 @@ Module PartnerStandIn
             If r.Header("x-auth-token") <> Account("MEDIB.AuthToken") Then Return Refuse(lStatus)
             Return Received("MEDIB", "productInventory", Records(Json(r.Body)))
         End If
+        If lPath.EndsWith("/oauth/token") Then
+            If r.Query("username") <> Account("WN.Username") OrElse r.Query("password") <> Account("WN.Password") OrElse r.Query("client_id") <> Account("WN.ClientId") OrElse r.Query("client_secret") <> Account("WN.ClientSecret") OrElse r.Query("grant_type") <> "password" Then
+                lStatus = 401
+                Return "{""error"":""invalid_grant""}"
+            End If
+            Return JsonConvert.SerializeObject(New With {.access_token = Issue("WN"), .token_type = "bearer"})
+        End If
+        If r.Url.Host = "pilsearch.com" AndAlso lPath.StartsWith("/InComing-API/api/") Then
+            Dim lParts As String() = lPath.Split("/"c)
+            If r.Query("access_token") <> Issued("WN") OrElse lParts(4) <> Account("WN.Username") Then Return Refuse(lStatus)
+            Return Received("WN", lParts(3), Records(Json(r.Body)))
+        End If
         If r.Body.StartsWith("did=") Then
             Dim lForm As Dictionary(Of String, String) = Form(r.Body)
             Dim lField As String = lForm.Keys.First(Function(k) k <> "did")
@@ -146,9 +158,9 @@ Module PartnerStandIn
         Return "{""message"":""Not found""}"
     End Function
 
-    ''' <summary>Parses JSON keeping each number's decimal places, as they were sent.</summary>
+    ''' <summary>Parses JSON keeping numbers and dates as they were sent.</summary>
     Private Function Json(ByVal lText As String) As JToken
-        Return JsonConvert.DeserializeObject(Of JToken)(lText, New JsonSerializerSettings With {.FloatParseHandling = FloatParseHandling.Decimal})
+        Return JsonConvert.DeserializeObject(Of JToken)(lText, New JsonSerializerSettings With {.FloatParseHandling = FloatParseHandling.Decimal, .DateParseHandling = DateParseHandling.None})
     End Function
 
     ''' <summary>A new token for the partner's account; only the latest one is honoured.</summary>

@@ -46,7 +46,8 @@ Namespace Global.System.Data.OleDb
             lBuilder.Pooling = False
             mConnection = New NpgsqlConnection(lBuilder.ConnectionString)
             mConnection.Open()
-            Using lCommand As New NpgsqlCommand("set datestyle = 'ISO, DMY'", mConnection)
+            ' Date literals read month first, as SQL Server's default language (us_english) reads them.
+            Using lCommand As New NpgsqlCommand("set datestyle = 'ISO, MDY'", mConnection)
                 lCommand.ExecuteNonQuery()
             End Using
         End Sub
