@@ -24,6 +24,9 @@ Public Module StandIn
         For Each lFolder As String In {"ErrLog", "partnerdata"}
             If Directory.Exists(Path.Combine(Application.StartupPath, lFolder)) Then Directory.Delete(Path.Combine(Application.StartupPath, lFolder), True)
         Next
+        For Each lFile As String In Directory.GetFiles(Path.Combine(Application.StartupPath, "ftproot"), "*", SearchOption.AllDirectories)
+            File.Delete(lFile)
+        Next
         Messages.Clear()
     End Sub
 
@@ -44,6 +47,11 @@ Public Module StandIn
         Dim lPath As String = Path.Combine(Application.StartupPath, "partnerdata", lPartner, lEndpoint & ".jsonl")
         If Not File.Exists(lPath) Then Return New List(Of Newtonsoft.Json.Linq.JObject)
         Return File.ReadAllLines(lPath).Select(Function(l) Newtonsoft.Json.JsonConvert.DeserializeObject(Of Newtonsoft.Json.Linq.JObject)(l, New Newtonsoft.Json.JsonSerializerSettings With {.FloatParseHandling = Newtonsoft.Json.FloatParseHandling.Decimal, .DateParseHandling = Newtonsoft.Json.DateParseHandling.None})).ToList()
+    End Function
+
+    ''' <summary>The JSON files the FTP server holds in a folder.</summary>
+    Public Function FtpFiles(ByVal lFolder As String) As List(Of Newtonsoft.Json.Linq.JObject)
+        Return Directory.GetFiles(Path.Combine(Application.StartupPath, "ftproot", lFolder)).Select(Function(f) Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(f))).ToList()
     End Function
 
     Public Function ErrLog(ByVal lFileName As String) As String

@@ -7,7 +7,10 @@ bash "$ROOT/stubs/sqlserver/start.sh" mirivik_template fresh
 dotnet build "$ROOT/stubs/partners/PartnerStandIn.vbproj" -nologo -v q
 dotnet build "$ROOT/tests/MiriVik.Tests.vbproj" -nologo -v q
 mono "$ROOT/stubs/partners/bin/Debug/PartnerStandIn.exe" 18089 "$ROOT/stubs/partners/accounts.txt" "$OUT/partnerdata" > "$OUT/partners.log" 2>&1 &
-trap "kill $! 2>/dev/null" EXIT
+PIDS=$!
+mkdir -p "$OUT/ftproot/Stock" "$OUT/ftproot/Item" "$OUT/ftproot/Price" "$OUT/ftproot/Member"
+/usr/bin/python3 -m pyftpdlib -i 127.0.0.1 -p 12121 -u medsmart -P medsmart-pass -w -d "$OUT/ftproot" > "$OUT/ftp.log" 2>&1 &
+trap "kill $PIDS $! 2>/dev/null" EXIT
 cd "$OUT"
 set +e
 rm -f results.xml

@@ -148,6 +148,10 @@ Module PartnerStandIn
             If r.Query("access_token") <> Issued("WN") OrElse lParts(4) <> Account("WN.Username") Then Return Refuse(lStatus)
             Return Received("WN", lParts(3), Records(Json(r.Body)))
         End If
+        If lPath.Contains("/api/v2/Sync/") Then
+            If r.Query("Username") <> Account("PROMPT.Username") OrElse r.Query("Userkey") <> Account("PROMPT.UserKey") OrElse r.Header("Authorization") <> Account("PROMPT.UserKey") Then Return Refuse(lStatus)
+            Return Received("PROMPT", lPath.Substring(lPath.LastIndexOf("/") + 1), Records(Json(r.Body)))
+        End If
         If r.Body.StartsWith("did=") Then
             Dim lForm As Dictionary(Of String, String) = Form(r.Body)
             Dim lField As String = lForm.Keys.First(Function(k) k <> "did")

@@ -38,8 +38,8 @@ Namespace Global.System.Data.OleDb
         Private ReadOnly mSql As String
         Private ReadOnly mEdits As New List(Of Edit)
         Private ReadOnly mAliases As New List(Of KeyValuePair(Of Integer, String))
-        Private ReadOnly mColumns As New List(Of KeyValuePair(Of Integer, String))
-        Private ReadOnly mTables As New List(Of KeyValuePair(Of Integer, String))
+        Private ReadOnly mColumns As New List(Of KeyValuePair(Of Integer, String()))
+        Private ReadOnly mTables As New List(Of KeyValuePair(Of Integer, String()))
 
         Private Sub New(ByVal lSql As String)
             mSql = lSql
@@ -98,15 +98,23 @@ Namespace Global.System.Data.OleDb
             Dim lEnd As Integer = lStart + lStatement.FragmentLength
             lResult.Sql = Render(lStart, lEnd).Trim.TrimEnd(";"c)
             lResult.Spellings = New Dictionary(Of String, String)(mSchemaSpellings, StringComparer.OrdinalIgnoreCase)
+            Dim lAliasTables As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
             For Each lTable In mTables.Where(Function(t) t.Key >= lStart AndAlso t.Key < lEnd)
-                If mTableSpellings.ContainsKey(lTable.Value) Then
-                    For Each lPair In mTableSpellings(lTable.Value)
+                lAliasTables(lTable.Value(1)) = lTable.Value(0)
+                If mTableSpellings.ContainsKey(lTable.Value(0)) Then
+                    For Each lPair In mTableSpellings(lTable.Value(0))
                         lResult.Spellings(lPair.Key) = lPair.Value
                     Next
                 End If
             Next
+            ' a.Name takes the spelling that a's table declares.
             For Each lColumn In mColumns.Where(Function(t) t.Key >= lStart AndAlso t.Key < lEnd)
-                If Not lResult.Spellings.ContainsKey(lColumn.Value) Then lResult.Spellings(lColumn.Value) = lColumn.Value
+                Dim lName As String = lColumn.Value(1)
+                If lAliasTables.ContainsKey(lColumn.Value(0)) AndAlso mTableSpellings.ContainsKey(lAliasTables(lColumn.Value(0))) AndAlso mTableSpellings(lAliasTables(lColumn.Value(0))).ContainsKey(lName) Then
+                    lResult.Spellings(lName) = mTableSpellings(lAliasTables(lColumn.Value(0)))(lName)
+                ElseIf Not lResult.Spellings.ContainsKey(lName) Then
+                    lResult.Spellings(lName) = lName
+                End If
             Next
             For Each lAlias In mAliases.Where(Function(t) t.Key >= lStart AndAlso t.Key < lEnd).OrderByDescending(Function(t) t.Key)
                 lResult.Spellings(lAlias.Value) = lAlias.Value
@@ -190,12 +198,13 @@ Namespace Global.System.Data.OleDb
             If node.ColumnName IsNot Nothing Then
                 mAliases.Add(New KeyValuePair(Of Integer, String)(node.StartOffset, node.ColumnName.Value))
             ElseIf TypeOf node.Expression Is ColumnReferenceExpression AndAlso CType(node.Expression, ColumnReferenceExpression).MultiPartIdentifier IsNot Nothing Then
-                mColumns.Add(New KeyValuePair(Of Integer, String)(node.StartOffset, CType(node.Expression, ColumnReferenceExpression).MultiPartIdentifier.Identifiers.Last.Value))
+                Dim lParts As IList(Of Identifier) = CType(node.Expression, ColumnReferenceExpression).MultiPartIdentifier.Identifiers
+                mColumns.Add(New KeyValuePair(Of Integer, String())(node.StartOffset, {If(lParts.Count > 1, lParts(lParts.Count - 2).Value, ""), lParts.Last.Value}))
             End If
         End Sub
 
         Public Overrides Sub Visit(ByVal node As NamedTableReference)
-            mTables.Add(New KeyValuePair(Of Integer, String)(node.StartOffset, node.SchemaObject.BaseIdentifier.Value))
+            mTables.Add(New KeyValuePair(Of Integer, String())(node.StartOffset, {node.SchemaObject.BaseIdentifier.Value, If(node.Alias IsNot Nothing, node.Alias.Value, node.SchemaObject.BaseIdentifier.Value)}))
         End Sub
 
         ''' <summary>[db].dbo.table and dbo.table name the one stand-in database's table.</summary>
