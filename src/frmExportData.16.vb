@@ -123,7 +123,7 @@ Partial Public Class frmExportData
                     mJsonStr = JsonConvert.SerializeObject(dt)
 
                     mResIds = (From dr1 As DataRow In dt.AsEnumerable
-                              Select CInt(dr1.Item(0))).ToList
+                              Select CInt(dr1.Item("customerid"))).ToList
 
                     mResIdstr = String.Join(",", mResIds.ToArray())
 
@@ -237,7 +237,7 @@ Partial Public Class frmExportData
                     mJsonStr = JsonConvert.SerializeObject(dt)
 
                     mResCodes = (From dr1 As DataRow In dt.AsEnumerable
-                              Select CInt(dr1.Item(0))).ToList
+                              Select CInt(dr1.Item("salesmanid"))).ToList
 
                     mResIdstr = String.Join(",", mResCodes.ToArray())
 

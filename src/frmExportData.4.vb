@@ -125,8 +125,8 @@ Partial Public Class frmExportData
                                 isErrPrompt = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
                             End If
                             If strTP.ToUpper = "KEIMD" Then isErrKEI = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
-                            ' MEDLEY shares the isErrKEI flag with KEIMD.
-                            If strTP.ToUpper = "MEDLEY" Then isErrKEI = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
+                            ' MEDLEY's MapBy sets isErrMedley, the flag its sync subs read.
+                            If strTP.ToUpper = "MEDLEY" Then isErrMedley = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
                         End While
                         dr.Close()
                     Else

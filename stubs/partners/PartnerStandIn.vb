@@ -152,6 +152,15 @@ Module PartnerStandIn
             If r.Query("Username") <> Account("PROMPT.Username") OrElse r.Query("Userkey") <> Account("PROMPT.UserKey") OrElse r.Header("Authorization") <> Account("PROMPT.UserKey") Then Return Refuse(lStatus)
             Return Received("PROMPT", lPath.Substring(lPath.LastIndexOf("/") + 1), Records(Json(r.Body)))
         End If
+        If {"/SyncCustomer", "/SyncProduct", "/SyncSalesman", "/syncoutstandingDetails"}.Any(Function(e) lPath.EndsWith(e)) Then
+            If r.Query("key") <> Account("KEIMD.Key") Then Return Refuse(lStatus)
+            Return Received("KEIMD", lPath.Substring(lPath.LastIndexOf("/") + 1), Records(Json(r.Body)))
+        End If
+        If lPath.Contains("/order/integration/es/") Then
+            Dim lBody As JToken = Json(r.Body)
+            If lBody("MedleyId").ToString <> Account("MEDLEY.Id") Then Return Refuse(lStatus)
+            Return Received("MEDLEY", lPath.TrimEnd("/"c).Substring(lPath.TrimEnd("/"c).LastIndexOf("/") + 1), Records(lBody))
+        End If
         If r.Body.StartsWith("did=") Then
             Dim lForm As Dictionary(Of String, String) = Form(r.Body)
             Dim lField As String = lForm.Keys.First(Function(k) k <> "did")
