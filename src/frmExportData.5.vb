@@ -410,8 +410,23 @@ Partial Public Class frmExportData
         End If
     End Sub
 
+    ''' <summary>
+    ''' Opens the settings panel of the first partner in the user type, as CheckTpSettings does.
+    ''' </summary>
     Private Sub btn_Settings_Click(sender As System.Object, e As System.EventArgs) Handles btn_Settings.Click
-
+        Select Case gUserType.Split(",")(0).ToUpper
+            Case "AIOCD" : AIOCDSettings()
+            Case "RETAILIO" : RetailioSettings()
+            Case "ZOMEDS" : ZomedsSettings()
+            Case "OG" : OGSettings()
+            Case "PHR" : PHRSettings()
+            Case "MEDIB" : MEDIBSettings()
+            Case "WN" : WantedNote()
+            Case "MEDSMART" : MedsMartSettings()
+            Case "PROMPT" : PROMPT()
+            Case "KEIMD" : KeimedSettings()
+            Case "MEDLEY" : MedleySettings()
+        End Select
     End Sub
 
 #End Region

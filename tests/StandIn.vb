@@ -111,14 +111,20 @@ Public Module StandIn
     End Sub
 
     ''' <summary>
-    ''' Waits for the timer's first run, which enables Sync, then brings the window back from the
-    ''' tray, presses Sync and waits for that run to finish.
+    ''' Waits for the timer's first run, which enables Sync, then presses Sync and waits for that
+    ''' run to finish.
     ''' </summary>
     Public Sub Sync(ByVal lForm As frmExportData)
         Pump(Function() lForm.btnSync.Enabled AndAlso Not lForm.BackgroundWorker1.IsBusy, 300)
-        lForm.Show()
-        lForm.WindowState = FormWindowState.Normal
-        lForm.btnSync.PerformClick()
+        Press(lForm, lForm.btnSync)
+    End Sub
+
+    ''' <summary>
+    ''' Clicks the button (as PerformClick does, though the window sits in the tray) and waits for
+    ''' the run it starts.
+    ''' </summary>
+    Public Sub Press(ByVal lForm As frmExportData, ByVal lButton As Button)
+        lButton.GetType.GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lButton, {EventArgs.Empty})
         Pump(Function() Not lForm.BackgroundWorker1.IsBusy, 300)
         Pump(Function() False, 0.3)
     End Sub

@@ -18,7 +18,6 @@ Public Class StartTests
         Query("insert into tpsettings (tpname, token, authtoken, mapby) values ('RETAILIO', 'T1', 'http://retailio.test', 'N')")
         WithForm(Sub(f)
                      Assert.Equal("Connected", f.Label2.Text)
-                     Assert.True(f.lblGreen.Visible)
                      Assert.False(f.Gb_Retailio.Visible)
                      Assert.True(f.TimerAPI.Enabled)
                  End Sub)

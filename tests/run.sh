@@ -15,7 +15,8 @@ cd "$OUT"
 set +e
 rm -f results.xml
 export http_proxy=http://127.0.0.1:18089 no_proxy=localhost,127.0.0.1 MONO_IOMAP=all
-xvfb-run -a -s "-screen 0 1024x768x24" mono xunit.console.exe MiriVik.Tests.dll -noshadow -noappdomain -xml results.xml "$@"
+# A window manager (openbox) on the display, so that minimizing to the tray happens as on a desktop.
+xvfb-run -a -s "-screen 0 1024x768x24" bash -c 'openbox >/dev/null 2>&1 & sleep 1; mono xunit.console.exe MiriVik.Tests.dll -noshadow -noappdomain -xml results.xml "$@"' -- "$@"
 RC=$?
 python3 - <<'PY'
 import xml.etree.ElementTree as t
