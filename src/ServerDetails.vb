@@ -14,7 +14,7 @@ Public Class ServerDetails
         End If
         Try
             File.WriteAllLines(Application.StartupPath & "\ServerDetail.txt", New String() {"Server=" & txtServer.Text.Trim, "Database=" & txtDatabase.Text.Trim,
-                "User=" & txtUser.Text.Trim, "Password=" & txtPassword.Text, "UserType=" & txtUserType.Text.Trim.Replace(" ", ""), "Interval=" & txtInterval.Value})
+                "User=" & txtUser.Text.Trim, "Password=" & txtPassword.Text, "UserType=" & txtUserType.Text.Trim.ToUpper.Replace(" ", ""), "Interval=" & txtInterval.Value})
             mSaved = True
             Me.Close()
         Catch ex As Exception
