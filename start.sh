@@ -6,12 +6,9 @@ set -e
 ROOT=$(cd "$(dirname "$0")" && pwd)
 DATA="$ROOT/stubs/partners/data"
 bash "$ROOT/stubs/sqlserver/start.sh" mirivik
-dotnet build "$ROOT/stubs/partners/PartnerStandIn.vbproj" -nologo -v q
 dotnet build "$ROOT/src/MiriVik.vbproj" -nologo -v q
-mono "$ROOT/stubs/partners/bin/Debug/PartnerStandIn.exe" 8089 "$ROOT/stubs/partners/accounts.txt" "$DATA" > "$ROOT/stubs/partners/partners.log" 2>&1 &
-PIDS=$!
-mkdir -p "$DATA/ftp/Stock" "$DATA/ftp/Item" "$DATA/ftp/Price" "$DATA/ftp/Member"
-/usr/bin/python3 -m pyftpdlib -i 127.0.0.1 -p 2121 -u medsmart -P medsmart-pass -w -d "$DATA/ftp" > "$ROOT/stubs/partners/ftp.log" 2>&1 &
-trap "kill $PIDS $! 2>/dev/null" EXIT
+mkdir -p "$DATA"
+PIDS=$(bash "$ROOT/stubs/partners/start.sh" "$DATA" 8089 2121)
+trap "kill $PIDS 2>/dev/null" EXIT
 export MONO_IOMAP=all http_proxy=http://127.0.0.1:8089 no_proxy=localhost,127.0.0.1
 if [ -n "$DISPLAY" ]; then mono "$ROOT/src/bin/Debug/MiriVik.exe"; else xvfb-run -a -s "-screen 0 1024x768x24" mono "$ROOT/src/bin/Debug/MiriVik.exe"; fi

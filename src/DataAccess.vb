@@ -17,7 +17,7 @@ Public Class DataAccess
     End Function
 
     Public Function ExecuteDataReader(ByVal lSql As String) As OleDbDataReader
-        Return NewCommand(lSql).ExecuteReader()
+        Return GetRecords(lSql)
     End Function
 
     Public Function ExecuteDataTable(ByVal lSql As String) As DataTable

@@ -21,10 +21,12 @@ Public Module StandIn
             Next
         End Using
         File.WriteAllLines(Path.Combine(Application.StartupPath, "ServerDetail.txt"), {"Server=localhost", "Database=miriviktest", "User=mirivik", "Password=mirivik", "UserType=" & lUserType, "Interval=5"})
-        For Each lFolder As String In {"ErrLog", "partnerdata"}
-            If Directory.Exists(Path.Combine(Application.StartupPath, lFolder)) Then Directory.Delete(Path.Combine(Application.StartupPath, lFolder), True)
+        If Directory.Exists(Path.Combine(Application.StartupPath, "ErrLog")) Then Directory.Delete(Path.Combine(Application.StartupPath, "ErrLog"), True)
+        ' What the stand-ins received goes; the FTP server's folders stay.
+        For Each lFolder As String In Directory.GetDirectories(Path.Combine(Application.StartupPath, "partnerdata")).Where(Function(d) Path.GetFileName(d) <> "ftp")
+            Directory.Delete(lFolder, True)
         Next
-        For Each lFile As String In Directory.GetFiles(Path.Combine(Application.StartupPath, "ftproot"), "*", SearchOption.AllDirectories)
+        For Each lFile As String In Directory.GetFiles(Path.Combine(Application.StartupPath, "partnerdata", "ftp"), "*", SearchOption.AllDirectories)
             File.Delete(lFile)
         Next
         Messages.Clear()
@@ -51,7 +53,7 @@ Public Module StandIn
 
     ''' <summary>The JSON files the FTP server holds in a folder.</summary>
     Public Function FtpFiles(ByVal lFolder As String) As List(Of Newtonsoft.Json.Linq.JObject)
-        Return Directory.GetFiles(Path.Combine(Application.StartupPath, "ftproot", lFolder)).Select(Function(f) Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(f))).ToList()
+        Return Directory.GetFiles(Path.Combine(Application.StartupPath, "partnerdata", "ftp", lFolder)).Select(Function(f) Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(f))).ToList()
     End Function
 
     Public Function ErrLog(ByVal lFileName As String) As String

@@ -4,13 +4,10 @@ set -e
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
 OUT="$ROOT/tests/bin/Debug"
 bash "$ROOT/stubs/sqlserver/start.sh" mirivik_template fresh
-dotnet build "$ROOT/stubs/partners/PartnerStandIn.vbproj" -nologo -v q
 dotnet build "$ROOT/tests/MiriVik.Tests.vbproj" -nologo -v q
-mono "$ROOT/stubs/partners/bin/Debug/PartnerStandIn.exe" 18089 "$ROOT/stubs/partners/accounts.txt" "$OUT/partnerdata" > "$OUT/partners.log" 2>&1 &
-PIDS=$!
-mkdir -p "$OUT/ftproot/Stock" "$OUT/ftproot/Item" "$OUT/ftproot/Price" "$OUT/ftproot/Member"
-/usr/bin/python3 -m pyftpdlib -i 127.0.0.1 -p 12121 -u medsmart -P medsmart-pass -w -d "$OUT/ftproot" > "$OUT/ftp.log" 2>&1 &
-trap "kill $PIDS $! 2>/dev/null" EXIT
+mkdir -p "$OUT/partnerdata"
+PIDS=$(bash "$ROOT/stubs/partners/start.sh" "$OUT/partnerdata" 18089 12121)
+trap "kill $PIDS 2>/dev/null" EXIT
 cd "$OUT"
 set +e
 rm -f results.xml

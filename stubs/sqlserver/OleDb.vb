@@ -9,7 +9,6 @@ Imports Npgsql
 Namespace Global.System.Data.OleDb
 
     Public Class OleDbConnection
-        Implements IDisposable
         Friend mConnection As NpgsqlConnection
         Public Property ConnectionString As String = ""
 
@@ -57,20 +56,14 @@ Namespace Global.System.Data.OleDb
         End Sub
 
         Public Function BeginTransaction() As OleDbTransaction
-            Return New OleDbTransaction(Me, mConnection.BeginTransaction())
+            Return New OleDbTransaction(mConnection.BeginTransaction())
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Close()
-        End Sub
     End Class
 
     Public Class OleDbTransaction
         Friend mTransaction As NpgsqlTransaction
-        Public ReadOnly Property Connection As OleDbConnection
 
-        Friend Sub New(ByVal lConnection As OleDbConnection, ByVal lTransaction As NpgsqlTransaction)
-            Connection = lConnection
+        Friend Sub New(ByVal lTransaction As NpgsqlTransaction)
             mTransaction = lTransaction
         End Sub
 
@@ -84,7 +77,6 @@ Namespace Global.System.Data.OleDb
     End Class
 
     Public Class OleDbCommand
-        Implements IDisposable
         Public Property CommandText As String
         Public Property Connection As OleDbConnection
         Public Property Transaction As OleDbTransaction
@@ -170,19 +162,14 @@ Namespace Global.System.Data.OleDb
             If lTable Is Nothing OrElse lTable.Rows.Count = 0 Then Return Nothing
             Return lTable.Rows(0)(0)
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
     ''' <summary>
     ''' Holds its rows in memory, so other commands may run on the connection while it is open.
     ''' </summary>
     Public Class OleDbDataReader
-        Implements IDisposable
         Private mTable As DataTable
         Private mRow As Integer = -1
-        Private mClosed As Boolean = False
 
         Friend Sub New(ByVal lTable As DataTable)
             mTable = lTable
@@ -191,12 +178,6 @@ Namespace Global.System.Data.OleDb
         Public ReadOnly Property HasRows As Boolean
             Get
                 Return mTable.Rows.Count > 0
-            End Get
-        End Property
-
-        Public ReadOnly Property FieldCount As Integer
-            Get
-                Return mTable.Columns.Count
             End Get
         End Property
 
@@ -218,18 +199,8 @@ Namespace Global.System.Data.OleDb
             End Get
         End Property
 
-        Public ReadOnly Property IsClosed As Boolean
-            Get
-                Return mClosed
-            End Get
-        End Property
-
+        ''' <summary>The rows are held in memory, so there is nothing to release.</summary>
         Public Sub Close()
-            mClosed = True
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Close()
         End Sub
     End Class
 
