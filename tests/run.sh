@@ -7,7 +7,7 @@ bash "$ROOT/stubs/sqlserver/start.sh" mirivik_template fresh
 dotnet build "$ROOT/tests/MiriVik.Tests.vbproj" -nologo -v q
 mkdir -p "$OUT/partnerdata"
 PIDS=$(bash "$ROOT/stubs/partners/start.sh" "$OUT/partnerdata" 18089 12121)
-trap "kill $PIDS 2>/dev/null" EXIT
+trap 'kill $PIDS 2>/dev/null' EXIT
 cd "$OUT"
 set +e
 rm -f results.xml
