@@ -411,22 +411,19 @@ Partial Public Class frmExportData
     End Sub
 
     ''' <summary>
-    ''' Opens the settings panel of the first partner in the user type, as CheckTpSettings does.
+    ''' The panels are for a partner with no settings row, so the first partner in the user type loses
+    ''' its rows (matched as CheckTpSettings matches them) and CheckTpSettings shows its panel.
     ''' </summary>
     Private Sub btn_Settings_Click(sender As System.Object, e As System.EventArgs) Handles btn_Settings.Click
-        Select Case gUserType.Split(",")(0).ToUpper
-            Case "AIOCD" : AIOCDSettings()
-            Case "RETAILIO" : RetailioSettings()
-            Case "ZOMEDS" : ZomedsSettings()
-            Case "OG" : OGSettings()
-            Case "PHR" : PHRSettings()
-            Case "MEDIB" : MEDIBSettings()
-            Case "WN" : WantedNote()
-            Case "MEDSMART" : MedsMartSettings()
-            Case "PROMPT" : PROMPT()
-            Case "KEIMD" : KeimedSettings()
-            Case "MEDLEY" : MedleySettings()
-        End Select
+        Try
+            If db.State = ConnectionState.Closed Then Connect()
+            Dim lCommand As New OleDb.OleDbCommand("delete from tpsettings where TPName like ?", db)
+            lCommand.Parameters.AddWithValue("TPName", "%" & gUserType.Split(",")(0) & "%")
+            lCommand.ExecuteNonQuery()
+        Catch ex As Exception
+            CreateTextFile("ErrlogSettings.txt", ex.Message)
+        End Try
+        CheckTpSettings()
     End Sub
 
 #End Region

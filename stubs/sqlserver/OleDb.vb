@@ -81,6 +81,7 @@ Namespace Global.System.Data.OleDb
         Public Property Connection As OleDbConnection
         Public Property Transaction As OleDbTransaction
         Public Property CommandTimeout As Integer = 30
+        Public ReadOnly Property Parameters As New OleDbParameterCollection
 
         Public Sub New(ByVal lSql As String, ByVal lConnection As OleDbConnection)
             CommandText = lSql
@@ -92,7 +93,12 @@ Namespace Global.System.Data.OleDb
         ''' </summary>
         Friend Function Run(ByRef lAffected As Integer) As DataTable
             Dim lResult As DataTable = Nothing
-            For Each lStatement As PgStatement In TSqlRewriter.Translate(CommandText)
+            ' Each ? mark becomes @p0, @p1 ..., a variable to ScriptDom and a parameter to Npgsql.
+            Dim lSql As String = CommandText
+            For i As Integer = 0 To Parameters.mValues.Count - 1
+                lSql = New Regex("\?").Replace(lSql, "@p" & i, 1)
+            Next
+            For Each lStatement As PgStatement In TSqlRewriter.Translate(lSql)
                 RunStatement(lStatement, lResult, lAffected)
             Next
             Return lResult
@@ -116,6 +122,9 @@ Namespace Global.System.Data.OleDb
             Using lCommand As New NpgsqlCommand(lSql, Connection.mConnection)
                 lCommand.CommandTimeout = CommandTimeout
                 If Transaction IsNot Nothing Then lCommand.Transaction = Transaction.mTransaction
+                For i As Integer = 0 To Parameters.mValues.Count - 1
+                    lCommand.Parameters.AddWithValue("p" & i, Parameters.mValues(i))
+                Next
                 Using lReader As NpgsqlDataReader = lCommand.ExecuteReader()
                     lCount = lReader.RecordsAffected
                     If lReader.FieldCount = 0 Then Return Nothing
@@ -162,6 +171,15 @@ Namespace Global.System.Data.OleDb
             If lTable Is Nothing OrElse lTable.Rows.Count = 0 Then Return Nothing
             Return lTable.Rows(0)(0)
         End Function
+    End Class
+
+    ''' <summary>The values of the command's ? marks, in order; their names are not used.</summary>
+    Public Class OleDbParameterCollection
+        Friend mValues As New List(Of Object)
+
+        Public Sub AddWithValue(ByVal lName As String, ByVal lValue As Object)
+            mValues.Add(lValue)
+        End Sub
     End Class
 
     ''' <summary>
