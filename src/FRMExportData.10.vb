@@ -75,7 +75,7 @@ Partial Public Class frmExportData
             If gFromAccess = False Then
                 lStrSql = "select " & mStkID & " as StockistID,a.TrimName as Chemist_Name,((case when isnull(a.Altercode,'') <>'' then a.Altercode + ' - ' else '' End) + isnull(a.Name,'')) as Chemist_Legal_Name,convert(nvarchar,a.Code) as ChemistCode  " &
                     ",case when a.address<>'' then ( a.address + (case when a.address1<>'' then ', ' + a.address1 else '' end) + (case when a.address2<>''  then ', ' + a.address2 else '' end)+ (case when a.address3<>'' then ', ' + a.address3 else '' end)) else null end as [Address]  " &
-                    ",a.mobile as MobileNo,isnull(a.DLNO,isnull(a.DLNO1,'')) as DLNumber,isnull(ae.City,'') as [City],isnull(a.StateCode,'') as [State]  " &
+                    ",a.mobile as MobileNo,case when isnull(a.DLNO,'')<>'' then a.DLNO else isnull(a.DLNO1,'') end as DLNumber,isnull(ae.City,'') as [City],isnull(a.StateCode,'') as [State]  " &
                     ",a.GSTNo as GSTNumber,isnull(ae.PIN,'') as Pincode,isnull(a.telephone,isnull(a.telephone1,'')) as Tel_No,isnull(a.EMail ,'') as [email]  " &
                     ",replace(convert(nvarchar,isnull(a.DLExpiry,''),106),' ','-') as [DLExpiry],isnull(zz.OSAmt,0.00) as [outstandingBal],a.CrLimitLock as creditDays,a.crlimit as creditLimit  " &
                     ",case when DATEDIFF(day,isnull((select top 1 bi.DueDate as d1 from Billost bi where bi.acno=a.code and bi.vtype like 'S[1-9B]' and bi.osamt>0 order by bi.DueDate desc),GETDATE()),GETDATE())> a.CrLimitLock then 0 else 1 end as allowCredit  " &
@@ -193,7 +193,7 @@ Dataend:
                          "+ case when i.ascm1 = 0 then '' else case when i.sscm1 = 0 then '' else ' , ' end + convert(varchar,i.ascm1) + ' + ' +  CONVERT(varchar,i.ascm2) end " & _
                          "+  case when i.bscm1 = 0 then '' else case when (i.sscm1 + i.ascm1) = 0 then '' else ' , ' end + convert(varchar,i.bscm1) + ' + ' +  CONVERT(varchar,i.bscm2) end " & _
                          "+  case when ie.HScmQty = 0 or ie.HScmQty is null then '' else case when (i.sscm1 + i.ascm1 + i.bscm1) = 0 then ''  else ' , ' end + convert(varchar,ie.HScmQty) +  ' + ' +  CONVERT(varchar,ie.HScmPer) + '%' end " & _
-                         "+ case when ie.QScmQty = 0 or ie.QScmQty is null then '' else case when (i.sscm1 + i.ascm1 + i.bscm1 +  ie.HScmQty) = 0 then '' else ' , ' end + convert(varchar,ie.QScmQty) + ' + ' +  CONVERT(varchar,ie.QScmPer) + '%' end "
+                         "+ case when ie.QScmQty = 0 or ie.QScmQty is null then '' else case when (i.sscm1 + i.ascm1 + i.bscm1 +  isnull(ie.HScmQty,0)) = 0 then '' else ' , ' end + convert(varchar,ie.QScmQty) + ' + ' +  CONVERT(varchar,ie.QScmPer) + '%' end "
         End If
         ' Every item missing from ItemAPISync is registered here with a null QtyOG, so the count
         ' below includes items never sent.
@@ -223,10 +223,10 @@ Dataend:
             ' Packsize is read from Pic for the trade names tested here, and from Pack otherwise.
             ' mHideCondn marks a product inactive when DefSaleOnMrpLess is set and does not
             ' contain mBranchCode.
-            If Microsoft.VisualBasic.Left(mTradename, 6) = "CYNODEX" Then
+            If Microsoft.VisualBasic.Left(mTradename, 7) = "CYNODEX" Then
                 mHideCondn = " or (i.DefSaleOnMrpLess is not null and i.DefSaleOnMrpLess<>'' and isnull(i.DefSaleOnMrpLess,'') not like '%" & mBranchCode & "%') "
                 mColumn = "isnull(i.Pic,'')"
-            ElseIf Microsoft.VisualBasic.Left(mTradename, 6) = "CYNODEX" Or mTradename = "CYNOREX" Or mTradename = "ELNOREL" Then
+            ElseIf Microsoft.VisualBasic.Left(mTradename, 7) = "CYNODEX" Or mTradename = "CYNOREX" Or mTradename = "ELNOREL" Then
                 mColumn = "isnull(i.Pic,'')"
             Else
                 mColumn = "isnull(i.Pack,'')"
@@ -380,7 +380,7 @@ Final:
                 mStkProdCode = ""
                 dt_Product.Rows.Clear()
 
-                If Microsoft.VisualBasic.Left(mTradename, 6) = "CYNODEX" Or mTradename = "CYNOREX" Then
+                If Microsoft.VisualBasic.Left(mTradename, 7) = "CYNODEX" Or mTradename = "CYNOREX" Then
                     mColumn = "i.Pic"
                 Else
                     mColumn = "i.Pack"

@@ -53,10 +53,9 @@ Module FTPUPDOWN
                 ' Only .txt names that resolve inside gDownFilePath are fetched, so a listed name
                 ' containing ".." or a rooted path is skipped.
                 If extension.ToUpper = ".TXT" AndAlso IsInsideFolder(gDownFilePath, gDownFilePath + "\" & subFilename) Then
-                    DownloadFile(subFilename, RootFolder)
-                    ' The remote file is removed after download; if that delete fails, the local
-                    ' copy is removed too.
-                    If deletefile(FTPUrl + RootFolder, subFilename) = False Then
+                    ' The remote file is removed only after a successful download; if that delete
+                    ' fails, the local copy is removed too.
+                    If DownloadFile(subFilename, RootFolder, EnableSsl) AndAlso deletefile(FTPUrl + RootFolder, subFilename, EnableSsl) = False Then
                         File.Delete(gDownFilePath + "\" & subFilename)
                     End If
                 End If
@@ -115,21 +114,19 @@ Module FTPUPDOWN
             End If
 
             Dim response As FtpWebResponse = CType(targetFTP.GetResponse(), FtpWebResponse)
-            Dim responseStream As Stream = response.GetResponseStream()
-            Dim reader As FileStream = File.Create(gDownFilePath + "\" & CurrFilename)
+            Using responseStream As Stream = response.GetResponseStream(), reader As FileStream = File.Create(gDownFilePath + "\" & CurrFilename)
 
-            ' VB array bounds are upper indexes, so this buffer holds 32769 bytes.
-            Dim buffer As Byte() = New Byte(32768) {}
-            Dim bytesRead As Integer = 1
-            ' bytesRead starts at 1 only to enter the loop, which ends when Read returns 0 at end
-            ' of stream.
-            While (bytesRead > 0)
-                bytesRead = responseStream.Read(buffer, 0, buffer.Length)
-                reader.Write(buffer, 0, bytesRead)
+                ' VB array bounds are upper indexes, so this buffer holds 32769 bytes.
+                Dim buffer As Byte() = New Byte(32768) {}
+                Dim bytesRead As Integer = 1
+                ' bytesRead starts at 1 only to enter the loop, which ends when Read returns 0 at
+                ' end of stream.
+                While (bytesRead > 0)
+                    bytesRead = responseStream.Read(buffer, 0, buffer.Length)
+                    reader.Write(buffer, 0, bytesRead)
 
-            End While
-            reader.Close()
-            responseStream.Close()
+                End While
+            End Using
             response.Close()
 
             targetFTP.Abort()
@@ -207,9 +204,9 @@ Module FTPUPDOWN
         fileStream.Read(fileContent, 0, fileContent.Length)
         fileStream.Close()
 
-        Dim requestStream As Stream = targetFTP.GetRequestStream()
-        requestStream.Write(fileContent, 0, fileContent.Length)
-        requestStream.Close()
+        Using requestStream As Stream = targetFTP.GetRequestStream()
+            requestStream.Write(fileContent, 0, fileContent.Length)
+        End Using
         ' Returns True whenever no exception was thrown; failures propagate to the caller.
         Return True
     End Function

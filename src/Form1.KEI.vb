@@ -86,7 +86,7 @@ Partial Public Class frmExportData
             End If
 
             If gFromAccess = False Then
-                lstr = "select convert(varchar,Acno) as [CustomerCode],convert(varchar,Vno) as [DocumentNumber],replace(convert(nvarchar(10),vdt,102),'.','-') + 'T00:00:00' as [DocumentDate] ,Acamt as [Amount],Osamt as [AdjustedAmount],(Acamt-osamt) as [PendingAmount],CONVERT(varchar,ISNULL(DueDate,vdt),103) as [DueDate]  ,'' as [Remarks] into zzTmpPROMPTDue from billost where slcd='CL' and OSAmtPROMPT = -999 "
+                lstr = "select convert(varchar,Acno) as [CustomerCode],convert(varchar,Vno) as [DocumentNumber],replace(convert(nvarchar(10),vdt,102),'.','-') + 'T00:00:00' as [DocumentDate] ,Acamt as [Amount],(Acamt-osamt) as [AdjustedAmount],Osamt as [PendingAmount],CONVERT(varchar,ISNULL(DueDate,vdt),103) as [DueDate]  ,'' as [Remarks] into zzTmpPROMPTDue from billost where slcd='CL' and OSAmtPROMPT = -999 "
             Else
                 ' Quotes in DateFormat are doubled so the format text stays inside the SQL
                 ' literal.
@@ -104,7 +104,7 @@ Partial Public Class frmExportData
                 ' which is converted to an Integer.
                 BackgroundWorker1.ReportProgress((100 / rowId) * i)
                 'CustomerCode,DocumentNumber,DocumentDate,Amount,AdjustedAmount,PendingAmount,DueDate
-                lstr = "select top " & recCount & " * from zzTmpPROMPTDue where convert(int,CustomerCode) > " & lastJobId & " order by convert(int,CustomerCode)"
+                lstr = "select top " & recCount & " with ties * from zzTmpPROMPTDue where convert(int,CustomerCode) > " & lastJobId & " order by convert(int,CustomerCode)"
                 dt = gda.ExecuteDataTable(lstr)
 
                 If dt.Rows.Count > 0 Then
@@ -134,7 +134,7 @@ Partial Public Class frmExportData
                 ' The update is keyed by customer, so every still-flagged bill of the customers in
                 ' this batch is marked as synced.
                 lstr = "update Billost set OSAmtPROMPT = osAmt where OSAmtPROMPT = -999 and acno in (" & sqlstr & ")"
-                gda.InsertUpdateDeleteRecord(lstr)
+                If sqlstr <> "" Then gda.InsertUpdateDeleteRecord(lstr)
                 sqlstr = ""
             Next i
             DropTable("zzTmpPROMPTDue")
@@ -219,7 +219,7 @@ Partial Public Class frmExportData
 
                 BackgroundWorker1.ReportProgress((100 / rowId) * i)
 
-                lstr = "select top " & recCount & " * from zzTmpPROMPTSch where convert(int,ProductCode) > " & lastJobId & " order by convert(int,ProductCode)"
+                lstr = "select top " & recCount & " with ties * from zzTmpPROMPTSch where convert(int,ProductCode) > " & lastJobId & " order by convert(int,ProductCode)"
                 dt = gda.ExecuteDataTable(lstr)
 
                 If dt.Rows.Count > 0 Then
@@ -354,7 +354,7 @@ Partial Public Class frmExportData
             For i = 1 To rowId
 
                 BackgroundWorker1.ReportProgress((100 / rowId) * i)
-                lstr = "select top " & recCount & " * from " & outsTable & " where Custid > " & lastJobId & " order by Custid"
+                lstr = "select top " & recCount & " with ties * from " & outsTable & " where Custid > " & lastJobId & " order by Custid"
                 dt = gda.ExecuteDataTable(lstr)
 
                 If dt.Rows.Count > 0 Then
@@ -491,10 +491,10 @@ Partial Public Class frmExportData
             End If
 
 
-            If Microsoft.VisualBasic.Left(mTradename, 6) = "CYNODEX" Then
+            If Microsoft.VisualBasic.Left(mTradename, 7) = "CYNODEX" Then
                 cQueryItemExcept = " or (i.DefSaleOnMrpLess is not null and i.DefSaleOnMrpLess<>'' and isnull(i.DefSaleOnMrpLess,'') not like '%" & Replace(mBranchCode, "'", "''") & "%') "
                 packType = "isnull(i.Pic,'')"
-            ElseIf Microsoft.VisualBasic.Left(mTradename, 6) = "CYNODEX" Or mTradename = "CYNOREX" Or mTradename = "ELNOREL" Then
+            ElseIf Microsoft.VisualBasic.Left(mTradename, 7) = "CYNODEX" Or mTradename = "CYNOREX" Or mTradename = "ELNOREL" Then
                 ' CYNOREX and ELNOREL send Pic as the pack size; all other trade names send
                 ' Pack.
                 packType = "isnull(i.Pic,'')"

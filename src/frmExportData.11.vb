@@ -72,9 +72,9 @@ Partial Public Class frmExportData
             End If
 
             If gFromAccess = False Then
-                ' Login_Name, UserName and password are all built from TrimName followed by the
-                ' numeric code.
-                mSql = "select " & mStkID & " as ClientID,M.TrimName +convert(nvarchar,M.code) as Login_Name,M.TrimName +convert(nvarchar,M.code) as UserName,M.TrimName +convert(nvarchar,M.code) as [password] " & _
+                ' Login_Name and UserName are built from TrimName followed by the numeric code; the
+                ' password is the salesman's own from the master row.
+                mSql = "select " & mStkID & " as ClientID,M.TrimName +convert(nvarchar,M.code) as Login_Name,M.TrimName +convert(nvarchar,M.code) as UserName,isnull(M.pwd,'') as [password] " & _
                 " ,M.name as Full_Name,isnull(M.mobile,0) as [Mobile_No],isnull(M.email,'')  as [email],convert(nvarchar,M.code) as ERPSalesmanID,0 as Latitude,0 as Longitude " & _
                 " ,case when M.status='*' then 0 else 1 end as [Active],'' as ProfileImage,'User' as [Role],'3' as Role_ID,'' as UserTasks,isnull(MonthlyTarget,0) as Salesman_Target " & _
                 " into zzTmpOGMst from master M with(nolock) where code >0 and slcd = 'SM' and (SyncMark  NOT like '%O%' or SyncMark ='' or SyncMark is null) "
@@ -311,12 +311,12 @@ Partial Public Class frmExportData
                 Exit Sub
             End If
 
-            If Strings.Left(mTradename, 6) = "CYNODEX" Then
+            If Strings.Left(mTradename, 7) = "CYNODEX" Then
                 ' Single quotes in the branch code are doubled so the value stays inside the SQL
                 ' string literal.
                 stkWhere = " and (i.DefSaleOnMrpLess is not null and i.DefSaleOnMrpLess<>'' and isnull(i.DefSaleOnMrpLess,'') not like '%" & Replace(mBranchCode, "'", "''") & "%') "
                 StrPackColumn = ",isnull(i.Pic,'')"
-            ElseIf Strings.Left(mTradename, 6) = "CYNODEX" Or mTradename = "CYNOREX" Or mTradename = "ELNOREL" Then
+            ElseIf Strings.Left(mTradename, 7) = "CYNODEX" Or mTradename = "CYNOREX" Or mTradename = "ELNOREL" Then
                 StrPackColumn = ",isnull(i.Pic,'')"
             Else
                 StrPackColumn = ",isnull(i.Pack,'')"
@@ -327,8 +327,8 @@ Partial Public Class frmExportData
                 "case when i.Sscm1>0 then Convert(varchar,i.Sscm1) + '+' + convert(varchar,i.Sscm2) else '' End as [Scheme], " & _
                 " convert(decimal(18,2),i.Mrp) as [Mrp],convert(decimal(18,2),i.Srate) as [Srate], c.name as [Company],isnull(m.Name,'') as [Category]," & _
                 "i.CGST AS [Cgstper],i.SGST as [Sgstper],i.IGST as  [Igstper],i.HSNCode  " & _
-                " INTO " & mTableName & " from Item i with(nolock)  left join Company c with(nolock) on c.code=i.Compcode " & _
-                "left join Master m with(nolock) on m.code=i.ItemCat and m.slcd='IC'  where i.code > 0 " & BatchMsg & stkWhere & "  order by  convert(int,i.code) ;"
+                " INTO " & mTableName & " from Item i with(nolock) inner join ItemAPISync it on i.code = it.itemc left join Company c with(nolock) on c.code=i.Compcode " & _
+                "left join Master m with(nolock) on m.code=i.ItemCat and m.slcd='IC'  where i.code > 0 and (i.clqty <> it.QtyMEDIB or it.QtyMEDIB is null) " & BatchMsg & stkWhere & "  order by  convert(int,i.code) ;"
 
                 ' After staging, double quotes and semicolons are removed from Name and Company,
                 ' square brackets become round ones, and backslashes become forward slashes.
@@ -457,7 +457,7 @@ Partial Public Class frmExportData
                 " m.name as [Area],isnull(ae.City,'') as [City],convert(nvarchar,ae.PIN) as [Pincode], " & _
                 " isnull(a.telephone1,'') as [Telephone],isnull(a.mobile,'') as [MobileNumber], " & _
                 " isnull(a.EMail ,'') as [Email],a.CSTNo as [CSTNumber],a.gstno as [GSTNumber], " & _
-                " isnull(a.DLNO,isnull(a.DLNO1,'')) as [LicenseNumber], " & _
+                " case when isnull(a.DLNO,'')<>'' then a.DLNO else isnull(a.DLNO1,'') end as [LicenseNumber], " & _
                 " m2.name as [Category],case when a.status = '*' or a.flag ='#HIDE' then 1 else 0 end as [Locked], " & _
                 " m1.name as [SalesmanName],m1.altercode as [SalesmanCode],'' as [Group],a.Altercode as [DisplayPartyCode]" & _
                 " into " & mTableName & " " & _

@@ -60,10 +60,9 @@ Partial Public Class frmExportData
                 For SalesmanBuff = 1 To TotalLoop
                     ' Reports the share of batches done; with 3 batches it reports 33, 67 and 100.
                     BackgroundWorker1.ReportProgress(100 / TotalLoop * SalesmanBuff)
-                    ' Keyset paging: each pass resumes after the highest code already sent.
-                    ' Without TOP, the first pass returns every remaining row, so later passes get
-                    ' an empty table and post nothing.
-                    sqlstr = "select * from " & ztable & " where convert(int,SalesmanCode) > " & MaxSalesmanCode & " order by convert(int,SalesmanCode)"
+                    ' Keyset paging: each pass takes up to RecordLimit rows after the highest code
+                    ' already sent.
+                    sqlstr = "select top " & RecordLimit & " * from " & ztable & " where convert(int,SalesmanCode) > " & MaxSalesmanCode & " order by convert(int,SalesmanCode)"
                     dt_SalesMan = gda.ExecuteDataTable(sqlstr)
                     If dt_SalesMan.Rows.Count > 0 Then
                         mJsonStr = Newtonsoft.Json.JsonConvert.SerializeObject(dt_SalesMan)
@@ -142,10 +141,10 @@ Partial Public Class frmExportData
             If TotalRecords = 0 Then
                 Exit Sub
             Else
-                If Microsoft.VisualBasic.Left(mTradename, 6) = "CYNODEX" Then
+                If Microsoft.VisualBasic.Left(mTradename, 7) = "CYNODEX" Then
                     where_2 = " or (i.DefSaleOnMrpLess is not null and i.DefSaleOnMrpLess<>'' and isnull(i.DefSaleOnMrpLess,'') not like '%" & Replace(mBranchCode, "'", "''") & "%') "
                     packCol = "isnull(i.Pic,'')"
-                ElseIf Microsoft.VisualBasic.Left(mTradename, 6) = "CYNODEX" Or mTradename = "CYNOREX" Or mTradename = "ELNOREL" Then
+                ElseIf Microsoft.VisualBasic.Left(mTradename, 7) = "CYNODEX" Or mTradename = "CYNOREX" Or mTradename = "ELNOREL" Then
                     packCol = "isnull(i.Pic,'')"
                 Else
                     packCol = "isnull(i.Pack,'')"
@@ -391,9 +390,9 @@ Partial Public Class frmExportData
         Dim retMst As String = "", obj_JToken_wn As Newtonsoft.Json.Linq.JObject
         Dim rid As String = ""
         ' mToken goes out as client_id and mAuth as client_secret, with grant_type password.
-        ' Values are inserted into the query string as they are.
+        ' Values are escaped for the query string.
         Dim fields As String = "?username={0}&password={1}&client_id={2}&client_secret={3}&grant_type={4}"
-        Dim querystring As String = String.Format(fields, mUserID, mPassword, mToken, mAuth, "password")
+        Dim querystring As String = String.Format(fields, Uri.EscapeDataString(mUserID), Uri.EscapeDataString(mPassword), Uri.EscapeDataString(mToken), Uri.EscapeDataString(mAuth), "password")
         Try
             If Not CheckForInternetConnection() Then
                 CreateTextFile("Err_WN_Info.txt", "No Internet Connectivity !!! Try later !", False)

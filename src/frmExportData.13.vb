@@ -214,7 +214,7 @@ Partial Public Class frmExportData
             ' The day is stored only after every page went through. If a full resend fails, the
             ' next run repeats the full resend.
             If tDt <> CDate(TDstr) Then
-                gda.InsertUpdateDeleteRecord("update ModuleName set dt1 ='" & TDstr & "'")
+                gda.InsertUpdateDeleteRecord("update ModuleName set dt1 ='" & TDstr & "' where mCaption='WN_ITEM'")
             End If
 
         Catch ex As Exception
@@ -297,7 +297,7 @@ Partial Public Class frmExportData
                              " case when a.address<>'' then ( a.address + (case when a.address1<>'' then ', ' + a.address1 else '' end) + (case when a.address2<>'' then ', ' + a.address2 else '' end) " & _
                              " + (case when a.address3 <>'' then ', ' + a.address3 else '' end) + (case when ac.PIN <>'' then ' - ' + convert(nvarchar,ac.PIN) else '' end) ) else null end as [address1], " & _
                              " isnull(ac.City,'') as [place], " & _
-                             " case when a.telephone <> '' then a.telephone1  else a.Mobile End as [phone], " & _
+                             " case when a.telephone <> '' then a.telephone  else a.Mobile End as [phone], " & _
                              " a.CrLimit as [creditLimit],convert(bit,case when a.status='*' then  0 else 1 end) as [active], " & _
                              " convert(bit,case when DATEDIFF(day,isnull((select top 1 bi.DueDate as d1 from Billost bi where bi.acno=a.code and bi.vtype like 'S[1-9B]' and bi.osamt>0 order by bi.DueDate desc),GETDATE()),GETDATE())> a.CrLimitLock then 0 else 1 end) as [billAllow], " & _
                              " convert(varchar,m.code) as [repId],m.name as [repName],isnull(replace(convert(nvarchar(10),a.ModDt,102),'.','-') + 'T00:00:00','')  as [modifiedDate],'' as [lastUpdate] " & _
@@ -453,7 +453,7 @@ Partial Public Class frmExportData
             For myPage As Integer = 1 To totalPage
                 BackgroundWorker1.ReportProgress(100 / totalPage * myPage)
 
-                qry = "select * from " & smTable & " where id > " & maxCode & " order by id"
+                qry = "select top " & pageSize & " * from " & smTable & " where id > " & maxCode & " order by id"
                 dt = gda.ExecuteDataTable(qry)
                 If dt.Rows.Count > 0 Then
                     mJsonStr = JsonConvert.SerializeObject(dt)
@@ -471,9 +471,9 @@ Partial Public Class frmExportData
                         CreateTextFile("ErrlogWN_Sman3_" & mStatusCode.ToString & ".txt", mStrResponse, False)
                         Exit Sub
                     Else
-                        ' Marks each rep in the work table by matching the master code, as text,
+                        ' Marks each rep of this page in the work table by matching the master code, as text,
                         ' to id. The guard avoids a second 'W'.
-                        qry = "update m set m.SyncMark =(isnull(m.SyncMark,'')+'W') from Master m inner join " & smTable & " zz on convert(nvarchar,m.code)=zz.id where m.slcd='SM' and " &
+                        qry = "update m set m.SyncMark =(isnull(m.SyncMark,'')+'W') from Master m inner join " & smTable & " zz on convert(nvarchar,m.code)=zz.id where m.slcd='SM' and zz.id in (" & idStr & ") and " &
                             "(m.SyncMark  NOT like '%W%' or m.SyncMark ='' or m.SyncMark is null) "
                         gda.InsertUpdateDeleteRecord(qry)
                         idStr = ""

@@ -99,7 +99,7 @@ Partial Public Class frmExportData
                 ' adding T00:00:00 yields an ISO 8601 midnight date-time.
                 mStrCustCode = "select '" & Replace(mUserID, "'", "''") & "' as [distributorId],Acno as [code],  convert(varchar,Vno) as [billNumber],replace(convert(nvarchar(10),vdt,102),'.','-') + 'T00:00:00' as [billDate],  Acamt as [amount],Osamt as [pAmt],0 as [aAmt],  replace(convert(nvarchar(10),duedate,102),'.','-') + 'T00:00:00' as [dueDate],  '" & Replace(mBranchName, "'", "''") & "' as distributorname into  zzTmpWNDue from billost  where slcd='CL' and OSAmtWN = -999 "
             Else
-                mStrCustCode = "select a.Code as [Code],a.Name,iif(isnull(a.address),'',a.address) as [Address],iif(isnull(a.Address1),'',a.Address1) as [Address1]  ,iif(isnull(a.Address2),'',a.Address2) as [Address2],iif(isnull(a.DLNO),iif(isnull(a.DLNO1),'',a.DLNO1),a.DLNO) as Dlno,a.GSTNo as [Gstno]  into zzTmpWNDue from acm a where a.slcd='CL' and a.code > 0 and ( a.DLNO<>'' or a.DLNO1<>'') "
+                mStrCustCode = "select '" & Replace(mUserID, "'", "''") & "' as [distributorId],Acno as [code],Vno as [billNumber],format(vdt,'yyyy-mm-dd') & 'T00:00:00' as [billDate],Acamt as [amount],Osamt as [pAmt],0 as [aAmt],format(duedate,'yyyy-mm-dd') & 'T00:00:00' as [dueDate],'" & Replace(mBranchName, "'", "''") & "' as distributorname into zzTmpWNDue from billost where slcd='CL' and OSAmtWN = -999 "
             End If
             gda.InsertUpdateDeleteRecord(mStrCustCode)
 
@@ -111,7 +111,7 @@ Partial Public Class frmExportData
                 BackgroundWorker1.ReportProgress(100 / numberOfLoops * i)
 
                 'ZzTmpWNDue is loop through by intLastRecCount records one by one (Passing json data into WN) 
-                mStrCustCode = "select top " & intLastRecCount & " * from zzTmpWNDue where convert(int,code) > " & mLastAcNo & " order by convert(int,code)"
+                mStrCustCode = "select top " & intLastRecCount & " with ties * from zzTmpWNDue where convert(int,code) > " & mLastAcNo & " order by convert(int,code)"
                 mDT = gda.ExecuteDataTable(mStrCustCode)
 
                 'If records are available in zzTmpWNDue
@@ -145,7 +145,7 @@ Partial Public Class frmExportData
 
                 'Update main table osamtWN and update in Billost
                 mStrCustCode = "update Billost set OSAmtWN = osAmt where OSAmtWN = -999 and acno in (" & mCustIds & ")"
-                gda.InsertUpdateDeleteRecord(mStrCustCode)
+                If mCustIds <> "" Then gda.InsertUpdateDeleteRecord(mStrCustCode)
                 mCustIds = ""
             Next
         Catch ex As Exception
@@ -251,7 +251,7 @@ Partial Public Class frmExportData
             If numberOfLoops = 0 Then Exit Sub
 
             'Pack column depends on trade name
-            If Strings.Left(mTradename, 6) = "CYNODEX" Or mTradename = "CYNOREX" Or mTradename = "ELNOREL" Then
+            If Strings.Left(mTradename, 7) = "CYNODEX" Or mTradename = "CYNOREX" Or mTradename = "ELNOREL" Then
                 lColumnName = "isnull(i.Pic,'')"
             Else
                 lColumnName = "isnull(i.Pack,'')"
@@ -475,7 +475,7 @@ Partial Public Class frmExportData
                 BackgroundWorker1.ReportProgress(100 / numberOfLoops * i)
 
                 'Main table is loop through by intLastRecCount records one by one (Passing json data into medSmart) 
-                mStrCustCode = "select top " & intLastRecCount & " * from {0} where ID > " & mLastAcNo & " order by ID"
+                mStrCustCode = "select top " & intLastRecCount & " * from {0} where convert(int,ID) > " & mLastAcNo & " order by convert(int,ID)"
                 mDT = gda.ExecuteDataTable(String.Format(mStrCustCode, mTableName))
 
                 'If records are available in main table

@@ -36,7 +36,7 @@ Partial Public Class frmExportData
             If gFromAccess = False Then
                 mTotalCount = gda.GetRecordsCount("Select count(*) from acm a with(nolock) where code > " & mTopCode & " and slcd = 'CL' and (SyncMark  NOT like '%P%' or SyncMark ='' or SyncMark is null)")
             Else
-                mTotalCount = gda.GetRecordsCount("Select count(*) from acm a where code > " & mTopCode & " and slcd = 'CL' and (SyncMark  NOT like '%P%' or SyncMark ='' or SyncMark is null")
+                mTotalCount = gda.GetRecordsCount("Select count(*) from acm a where code > " & mTopCode & " and slcd = 'CL' and (SyncMark  NOT like '%P%' or SyncMark ='' or SyncMark is null)")
             End If
 
             ' The / division gives a Double, which is rounded into the Integer, and the next line
@@ -65,8 +65,8 @@ Partial Public Class frmExportData
                 SelectString = "select convert(varchar,a.code) as [Code],a.Name as [Name], " & _
                 " isnull(a.address,'') as [Address1],isnull(a.address1,'') as [Address2],isnull(a.address3,'') as [Address3],isnull(a.statecode,'') as [State], " & _
                 " isnull(ac.City,'') as [City],m1.name as [Area],isnull(convert(varchar,ac.Pin),'') as [Pincode],isnull(a.ContactPerson1,'') as [Keyperson], " & _
-                " case when a.telephone <> '' then a.telephone1  else a.Mobile End as [Cell],case when a.telephone <> '' then a.telephone1  else a.Mobile End as [Phone],isnull(a.email,'') as [Email], " & _
-                " isnull(a.DLNO,isnull(a.DLNO1,'')) as DrugLic1,isnull(a.DLNO1,'') as DrugLic2,'' as DrugLic3 ,'' as DrugLic4,'' as DrugLic5,'' as DrugLic6,convert(varchar,a.sman) as [SalesmenCode], " & _
+                " case when a.telephone <> '' then a.telephone  else a.Mobile End as [Cell],case when a.telephone <> '' then a.telephone  else a.Mobile End as [Phone],isnull(a.email,'') as [Email], " & _
+                " case when isnull(a.DLNO,'')<>'' then a.DLNO else isnull(a.DLNO1,'') end as DrugLic1,isnull(a.DLNO1,'') as DrugLic2,'' as DrugLic3 ,'' as DrugLic4,'' as DrugLic5,'' as DrugLic6,convert(varchar,a.sman) as [SalesmenCode], " & _
                 " isnull(a.GSTNo,'') as GSTIN,isnull(a.pan,'') as [PAN], " & _
                 " convert(bit,case when a.status='*' then  0 else 1 end) as [IsLocked], " & _
                 " convert(bit,case when DATEDIFF(day,isnull((select top 1 bi.DueDate as d1 from Billost bi where bi.acno=a.code and bi.vtype like 'S[1-9B]' and bi.osamt>0 order by bi.DueDate desc),GETDATE()),GETDATE())> a.CrLimitLock then 0 else 1 end) as [IsLockedBilling], " & _
@@ -88,7 +88,7 @@ Partial Public Class frmExportData
             Else
                 SelectString = "select a.Code as [Code],a.Name,iif(isnull(a.address),'',a.address) as [Address],iif(isnull(a.Address1),'',a.Address1) as [Address1] " & _
                 " ,iif(isnull(a.Address2),'',a.Address2) as [Address2],iif(isnull(a.DLNO),iif(isnull(a.DLNO1),'',a.DLNO1),a.DLNO) as Dlno,a.GSTNo as [Gstno] " & _
-                " into zzTmpWNCust from acm a where a.slcd='CL' and a.code > 0 and ( a.DLNO<>'' or a.DLNO1<>'') "
+                " into zzTmpPROMPTCust from acm a where a.slcd='CL' and a.code > 0 and ( a.DLNO<>'' or a.DLNO1<>'') "
             End If
 
             gda.InsertUpdateDeleteRecord(SelectString)
@@ -353,7 +353,7 @@ Partial Public Class frmExportData
                 If gFromAccess = False Then
                     SelectString = "select top " & mPerPage & " * from " & mTableName & " where convert(int,ProductCode) > " & TopCode & " order by convert(int,ProductCode)"
                 Else
-                    SelectString = "select top " & mPerPage & " * from " & mTableName & " where val(code)>" & TopCode & " order by val(pcode)"
+                    SelectString = "select top " & mPerPage & " * from " & mTableName & " where val(ProductCode)>" & TopCode & " order by val(ProductCode)"
                 End If
                 dt = gda.ExecuteDataTable(SelectString)
 
@@ -380,9 +380,10 @@ Partial Public Class frmExportData
 
                         ' This also stores the sent quantity in QtyPROMPT. Items whose only change
                         ' was clqty then no longer differ in the product sync's count, and the
-                        ' product sync will not resend them until clqty changes again.
+                        ' product sync will not resend them until clqty changes again. An item the
+                        ' product sync has never sent keeps its null QtyPROMPT, so its details still go.
                         gda.InsertUpdateDeleteRecord("update It set It.QtyPROMPT = i.clqty from ItemAPISync It inner join  item i on It.itemc = i.code " & _
-                                      " where It.itemc in (" & ProductCode & ")")
+                                      " where It.QtyPROMPT is not null and It.itemc in (" & ProductCode & ")")
 
                         mJsonStr = ""
                         lXtraFields = ""

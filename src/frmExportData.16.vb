@@ -156,7 +156,7 @@ Partial Public Class frmExportData
             CreateTextFile("ErrlogKEI_Cust4.txt", ex.Message & vbNewLine & mStrResponse, False)
         Finally
             DropTable(mTempTableName)
-            DropTable("zzTmpCustOsAmt")
+            DropTable("zzTmpCustOsAmt" & mPrefix)
         End Try
     End Sub
 
@@ -311,7 +311,7 @@ Partial Public Class frmExportData
             If gFromAccess = False Then
                 mTotalCount = gda.GetRecordsCount("Select count(*) from acm a with(nolock) where code > " & mCode & " and slcd = 'CL' and (SyncMark  NOT like '%Y%' or SyncMark ='' or SyncMark is null)")
             Else
-                mTotalCount = gda.GetRecordsCount("Select count(*) from acm a where code > " & mCode & " and slcd = 'CL' and (SyncMark  NOT like '%Y%' or SyncMark ='' or SyncMark is null")
+                mTotalCount = gda.GetRecordsCount("Select count(*) from acm a where code > " & mCode & " and slcd = 'CL' and (SyncMark  NOT like '%Y%' or SyncMark ='' or SyncMark is null)")
             End If
 
             mTotalFetches = CInt(mTotalCount / mFetchCount)
@@ -330,7 +330,7 @@ Partial Public Class frmExportData
                 mQry = "select convert(varchar,a.code) as [Code],a.Name as [Name],isnull(ac.City,'') as [City],isnull(a.statecode,'') as [State], " &
                         " isnull(a.address,'') as [Address],isnull(a.address1,'') as [Address1],isnull(a.address3,'') as [Address2]," &
                         "isnull(convert(varchar,ac.Pin),'') as [Pincode], " &
-                        " case when a.telephone <> '' then a.telephone1  else a.Mobile End as [Mobile],isnull(a.email,'') as [Email],isnull(a.Dlno,'') as [Dlno],isnull(a.GSTNo,'') as [Gstno]  into zzTmpMEDLEYCust" &
+                        " case when a.telephone <> '' then a.telephone  else a.Mobile End as [Mobile],isnull(a.email,'') as [Email],isnull(a.Dlno,'') as [Dlno],isnull(a.GSTNo,'') as [Gstno]  into zzTmpMEDLEYCust" &
                         " from acm a with(nolock)  left join acmextra ac with(nolock) on  (ac.code=a.code and ac.slcd='CL') " &
                         "   where a.slcd='CL' and a.code > 0 and (a.SyncMark  NOT like '%Y%' or a.SyncMark ='' or a.SyncMark is null) " & mWhere & " order by convert(int,a.code) ; "
                 ' The same character clean-up as in the KEI customer export, applied to Name,
@@ -341,7 +341,7 @@ Partial Public Class frmExportData
                 mQry = mQry & ",Address1 = REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(Address1,'""',''),']',')'),'[','('),';',''),'\','/') "
             Else
                 mQry = "select a.Code as [Code],a.Name,iif(isnull(a.address),'',a.address) as [Address],iif(isnull(a.Address1),'',a.Address1) as [Address1] " &
-                       " ,iif(isnull(a.Address2),'',a.Address2) as [Address2],iif(isnull(a.DLNO),iif(isnull(a.DLNO1),'',a.DLNO1),a.DLNO) as Dlno,a.GSTNo as [Gstno]  into zzTmpWNCust from acm a where a.slcd='CL' and a.code > 0 and ( a.DLNO<>'' or a.DLNO1<>'')"
+                       " ,iif(isnull(a.Address2),'',a.Address2) as [Address2],iif(isnull(a.DLNO),iif(isnull(a.DLNO1),'',a.DLNO1),a.DLNO) as Dlno,a.GSTNo as [Gstno]  into zzTmpMEDLEYCust from acm a where a.slcd='CL' and a.code > 0 and ( a.DLNO<>'' or a.DLNO1<>'')"
             End If
             gda.InsertUpdateDeleteRecord(mQry, 0)
             BackgroundWorker1.ReportProgress(mTotalFetches)
@@ -462,17 +462,17 @@ Partial Public Class frmExportData
 
             If gFromAccess = False Then
                 mQry = " select CONVERT(varchar,i.code) as [Code],i.name as [Name],i.clqty as [Qty],i.Pack as [Pack],'' as [Scheme],isnull(i.mrp,0) as [Mrp],isnull(i.Srate,0) as [Srate]," &
-                   " isnull(c.name,'') as [Company],isnull(m.name,'') as [Category],CONVERT(varchar,i.Cgst) as Cgstper,CONVERT(varchar,i.Sgst) as Sgstper,CONVERT(varchar,i.Cgst) as Igstper,isnull(i.hsncode,'') as Hsncode  " &
+                   " isnull(c.name,'') as [Company],isnull(m.name,'') as [Category],CONVERT(varchar,i.Cgst) as Cgstper,CONVERT(varchar,i.Sgst) as Sgstper,CONVERT(varchar,i.Igst) as Igstper,isnull(i.hsncode,'') as Hsncode  " &
                    "into " & mTempTableName & " from item i with(nolock) left join " &
                    " Company c with(nolock) on c.code=i.Compcode " &
-                   " left join Master m with(nolock) on (i.code =m.code and m.slcd='IC') " &
+                   " left join Master m with(nolock) on (i.ItemCat =m.code and m.slcd='IC') " &
                    " left join ItemAPISync it on i.code = it.itemc " &
                    " where i.code > 0 and (i.clqty <> it.QtyMEDLEY or it.QtyMEDLEY is null) " &
                    " order by  convert(int,i.code) ;"
                 ' Strips the same characters from Company and Name before serialising.
                 mQry = mQry & " update " & mTempTableName & " set " &
-                 " Company = REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(Company,'',''),']',')'),'[','('),';',''),'\','/') " &
-                 ",Name = REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(Name,'',''),']',')'),'[','('),';',''),'\','/') "
+                 " Company = REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(Company,'""',''),']',')'),'[','('),';',''),'\','/') " &
+                 ",Name = REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(Name,'""',''),']',')'),'[','('),';',''),'\','/') "
             End If
             gda.InsertUpdateDeleteRecord(mQry, 0)
             BackgroundWorker1.ReportProgress(mTotalFetches)

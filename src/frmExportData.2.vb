@@ -9,12 +9,15 @@ Partial Public Class frmExportData
     Protected Sub Switch(ByVal bool As Boolean, Optional ByVal lMessage As String = "")
         If lblGreen.InvokeRequired Then
             lblGreen.Invoke(New SwitchDelegate(AddressOf Switch), bool, lMessage)
+            Return
         End If
         If lblRed.InvokeRequired Then
             lblRed.Invoke(New SwitchDelegate(AddressOf Switch), bool, lMessage)
+            Return
         End If
         If Label2.InvokeRequired Then
             Label2.Invoke(New SwitchDelegate(AddressOf Switch), bool, lMessage)
+            Return
         End If
         ' False shows the red indicator with the caller's message. True always shows "Connected"
         ' and ignores lMessage.
@@ -72,7 +75,7 @@ Partial Public Class frmExportData
         ' Resetting to 0 keeps a status code from the previous call from being read as this call's
         ' result.
         mStatusCode = 0
-        Dim lOptions As String = String.Format("?DeveloperID={0}&UserID={1}&Password={2}", mDeveloperID, mUserID, mPassword)
+        Dim lOptions As String = String.Format("?DeveloperID={0}&UserID={1}&Password={2}", Uri.EscapeDataString(mDeveloperID), Uri.EscapeDataString(mUserID), Uri.EscapeDataString(mPassword))
         Try
             ' SecurityProtocol is process-wide. It affects every HttpWebRequest opened afterwards,
             ' including the background worker's.
@@ -84,7 +87,7 @@ Partial Public Class frmExportData
                 ' non-Latin names reach the server altered. The same holds in methodRequest.
                 Using lMemoryStream As New MemoryStream(System.Text.Encoding.ASCII.GetBytes(ReqString))
                     Using lReqStream As Stream = Compress(lMemoryStream)
-                        ReDim byteArray(System.Convert.ToInt32(lReqStream.Length))
+                        ReDim byteArray(System.Convert.ToInt32(lReqStream.Length) - 1)
                         lReqStream.Read(byteArray, 0, byteArray.Length)
                     End Using
                 End Using
@@ -144,7 +147,7 @@ Partial Public Class frmExportData
                 mStrResponse = oReader.ReadToEnd().Trim
                 oReader.Close()
             End Using
-        Catch webexc As WebException
+        Catch webexc As WebException When webexc.Response IsNot Nothing
             mStatusCode = (TryCast(webexc.Response, HttpWebResponse)).StatusCode
             mResError = True
             Using stream = New StreamReader(webexc.Response.GetResponseStream())
@@ -175,7 +178,7 @@ Partial Public Class frmExportData
 
         If lUtype = "OG" Then
             request.ContentType = "application/json"
-            request.Headers.Add("Bearer ", mToken)
+            request.Headers.Add("Authorization", "Bearer " & mToken)
         ElseIf lUtype = "KEI" Then 'Kemied
             request.ContentType = "application/json"
             request.Headers.Add("Authorization", "Bearer " & mToken)
@@ -219,6 +222,11 @@ Partial Public Class frmExportData
                     End Try
                 End Using
             End Using
+        Catch webexc As WebException When webexc.Response Is Nothing
+            ' A time-out or a failed connection has no response; it is reported as in
+            ' PostRequest.
+            mStrResponse = webexc.Message
+            mStatusCode = profileErrors.ConnectionError
         Catch webexc As WebException
             mStatusCode = (TryCast(webexc.Response, HttpWebResponse)).StatusCode
             mResError = True
@@ -271,6 +279,11 @@ Partial Public Class frmExportData
                     End Try
                 End Using
             End Using
+        Catch webexc As WebException When webexc.Response Is Nothing
+            ' A time-out or a failed connection has no response; it is reported as in
+            ' PostRequest.
+            mStrResponse = webexc.Message
+            mStatusCode = profileErrors.ConnectionError
         Catch webexc As WebException
             Dim httpResponse = TryCast(webexc.Response, HttpWebResponse)
             mStatusCode = httpResponse.StatusCode

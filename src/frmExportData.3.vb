@@ -236,6 +236,7 @@ Partial Public Class frmExportData
                     ' check of later partners and brings up only that partner's panel, since every
                     ' panel shares Gb_SettingCtrl.
                     If DR.HasRows = False Then
+                        DR.Close()
                         BackgroundWorker1.CancelAsync()
                         falg = False
                         ' A non-empty central sale unit shows the less-percent panels. Only the
@@ -279,6 +280,7 @@ Partial Public Class frmExportData
                     ' falg ends up reflecting the last partner processed. An exception leaves it
                     ' at its previous value, so an error on the first partner keeps sync from
                     ' starting.
+                    DR.Close()
                     falg = True
 
                 Catch ex As Exception
@@ -417,7 +419,7 @@ Partial Public Class frmExportData
             ' The connection must be open before BeginTransaction.
             If db.State = ConnectionState.Closed Then Connect()
             ' All four updates share one transaction, so a failure in any of them rolls back every
-            ' one. The exception is not rethrown, and callers cannot tell that it failed.
+            ' one. The exception is not rethrown; it is logged to ErrlogUpdScm.txt.
             db1Trans = db.BeginTransaction
             ' For each item, this takes the batch with the lowest psrlno that has nonzero stock
             ' and enough unheld quantity to cover scm1+scm2. The batch must also not be held ('H')
@@ -445,6 +447,7 @@ Partial Public Class frmExportData
             If db1Trans IsNot Nothing Then
                 db1Trans.Rollback()
             End If
+            CreateTextFile("ErrlogUpdScm.txt", ex.Message, False)
         End Try
     End Sub
 

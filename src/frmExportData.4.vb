@@ -30,7 +30,7 @@ Partial Public Class frmExportData
         DeleteOldLogFiles()
         ' The FIFO scheme refresh is skipped for the listed trade names, when mLaptopSettings
         ' contains #LIT, or when mScmFromItMst is Y.
-        If Strings.Left(mTradename, 6) <> "CYNODEX" And mTradename <> "CYNOREX" And mTradename <> "DORSANIX" And Not mLaptopSettings.Contains("#LIT") And mScmFromItMst <> "Y" Then
+        If Strings.Left(mTradename, 7) <> "CYNODEX" And mTradename <> "CYNOREX" And mTradename <> "DORSANIX" And Not mLaptopSettings.Contains("#LIT") And mScmFromItMst <> "Y" Then
             If gUserType.ToString.ToUpper = "UPDSCM" Then TimerAPI.Interval = mInterval
             ' mAdminDbName is reset and reloaded inside the loop below. At this point it still
             ' holds the value from the last platform read on the previous run.
@@ -137,8 +137,11 @@ Partial Public Class frmExportData
                     End If
                 Catch ex As Exception
                     ' Any failure while reading settings is logged and ends the whole run, so
-                    ' platforms later in the list are not processed until the next run.
+                    ' platforms later in the list are not processed until the next run. The reader
+                    ' and the shared connection are closed first.
                     CreateTextFile("Errlog.txt", ex.Message, False)
+                    If dr IsNot Nothing Then dr.Close()
+                    If db.State = ConnectionState.Open Then db.Close()
                     Exit Sub
                 End Try
                 ' When required settings are blank, only this platform is skipped. A message goes
@@ -342,9 +345,9 @@ Partial Public Class frmExportData
             ProgressBar1.Visible = True
         End If
         ' ProgressBar.Value throws when given a value outside Minimum..Maximum (0..100 by
-        ' default). A report of 150 is therefore shown as 1. A negative report would still throw.
+        ' default). A report of 150 is therefore shown as full. A negative report would still throw.
         If e.ProgressPercentage > 100 Then
-            ProgressBar1.Value = 1
+            ProgressBar1.Value = 100
         Else
             ProgressBar1.Value = e.ProgressPercentage
         End If

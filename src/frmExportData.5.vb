@@ -76,9 +76,9 @@ Partial Public Class frmExportData
                          "'" & txt_BaseUrlRetailio.Text.Trim.Replace("'", "''") & "','N','" & txtDBname_Retailio.Text.Trim.Replace("'", "''") & "',"
 
 
-                ' StockLessPer is numeric, so the decimal is appended without quotes. A value of
-                ' 2.5 closes the statement as ...,2.5).
-                sqlstr &= "" & txtLessPer_Retailio.Value & ")"
+                ' StockLessPer is numeric, so the decimal is appended without quotes, written with
+                ' a dot in any culture. A value of 2.5 closes the statement as ...,2.5).
+                sqlstr &= "" & txtLessPer_Retailio.Value.ToString(Globalization.CultureInfo.InvariantCulture) & ")"
 
 
             ElseIf Gb_ZOMEDS.Visible = True Then
@@ -244,7 +244,7 @@ Partial Public Class frmExportData
                         "'" & txt_WanNoteUsername.Text.Trim.Replace("'", "''") & "','" & txt_WanNotePassword.Text.Trim.Replace("'", "''") & "','N','" & txtDBName_Wn.Text.Trim.Replace("'", "''") & "',"
 
                 ' Appended unquoted as a number, as in the Retailio branch.
-                sqlstr &= "" & txtLessPer_Wn.Value & ")"
+                sqlstr &= "" & txtLessPer_Wn.Value.ToString(Globalization.CultureInfo.InvariantCulture) & ")"
 
             ElseIf Gb_MedsMart.Visible = True Then
 
@@ -281,7 +281,7 @@ Partial Public Class frmExportData
 
                 ' Argument order sets the column mapping. Dist rate goes to BalQtyType,
                 ' institutional rate to MinOrderAmt and trade rate to LeastLevel.
-                sqlstr = String.Format(sqlstr, txtVendor_Medsmart.Text.Trim.Replace("'", "''"), txtStoreId_MedsMart.Text.Trim.Replace("'", "''"), txtUrl_MedsMart.Text.Trim.Replace("'", "''"), txtUName_MedSmart.Text.Trim.Replace("'", "''"), txtPass_MedsMart.Text.Trim.Replace("'", "''"), txtDistRate_Medsmart.Value, txtInstitunalRate_Medsmart.Value, txtTradeRate_MedsMart.Value)
+                sqlstr = String.Format(Globalization.CultureInfo.InvariantCulture, sqlstr, txtVendor_Medsmart.Text.Trim.Replace("'", "''"), txtStoreId_MedsMart.Text.Trim.Replace("'", "''"), txtUrl_MedsMart.Text.Trim.Replace("'", "''"), txtUName_MedSmart.Text.Trim.Replace("'", "''"), txtPass_MedsMart.Text.Trim.Replace("'", "''"), txtDistRate_Medsmart.Value, txtInstitunalRate_Medsmart.Value, txtTradeRate_MedsMart.Value)
 
 
             ElseIf Gb_PROMPT.Visible = True Then

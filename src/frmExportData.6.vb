@@ -91,7 +91,7 @@ Partial Public Class frmExportData
                        ",isnull(m.name,'') as Area, ac.PIN  as Pincode" &
                        ",isnull(a.ContactPerson1,'') as Keyperson  " &
                        ", isnull(a.mobile,'') as Cell,isnull(a.telephone,'') as Phone" &
-                       ",isnull(a.email,'') as Email,isnull(a.DLNO,isnull(a.DLNO1,'')) as DrugLic1,isnull(a.DLNO1,'') as DrugLic2" &
+                       ",isnull(a.email,'') as Email,case when isnull(a.DLNO,'')<>'' then a.DLNO else isnull(a.DLNO1,'') end as DrugLic1,isnull(a.DLNO1,'') as DrugLic2" &
                        ",'' as DrugLic3 ,'' as DrugLic4,'' as DrugLic5,'' as DrugLic6" &
                        ",a.GSTNo as GSTN  " &
                        ",case when a.status='*' then 'TRUE' " & mDrugLic1 & " else 'FALSE' end as [Deleted] " &
@@ -147,9 +147,13 @@ Partial Public Class frmExportData
                 mStrData = "Code|CompanionCode|Name|Address1|Address2|Address3|City|State|Area|Pincode|" &
                     "KeyPerson|Cell|Phone|Email|DrugLic1|DrugLic2|DrugLic3|DrugLic4|DrugLic5|DrugLic6|GSTN|Deleted" & vbCrLf
                 ' Paging by key: each batch takes the next 3000 rows with code above the last code
-                ' read. This only works because both the temp table query and this query order by
-                ' code.
-                mQry = "select top " & mBatchSize & " * from zzTmpAIOCDCust where code>" & mFetchCode & " order by code"
+                ' read. The server's Code is text, so it is converted to int for both the filter and
+                ' the order.
+                If gFromAccess = False Then
+                    mQry = "select top " & mBatchSize & " * from zzTmpAIOCDCust where convert(int,code)>" & mFetchCode & " order by convert(int,code)"
+                Else
+                    mQry = "select top " & mBatchSize & " * from zzTmpAIOCDCust where code>" & mFetchCode & " order by code"
+                End If
 
                 cmdCustomer2 = gda.ExecuteDataReader(mQry)
                 If cmdCustomer2.HasRows Then
@@ -199,10 +203,11 @@ Partial Public Class frmExportData
             cmdCustomer1 = gda.ExecuteDataReader("Select isnull(Dt1,'01-01-2000') as dt from modulename where mcaption='AIOCDLastSyncDt'")
             If cmdCustomer1.HasRows Then
                 cmdCustomer1.Read()
-                gda.InsertUpdateDeleteRecord("Update modulename set dt1='" & Format(Date.Now, DateFormat) & "'")
+                gda.InsertUpdateDeleteRecord("Update modulename set dt1='" & Format(Date.Now, DateFormat) & "' where mcaption='AIOCDLastSyncDt'")
             Else
                 gda.InsertUpdateDeleteRecord("Insert into modulename(Mcaption,dt1)values('AIOCDLastSyncDt','" & Format(Date.Now, DateFormat) & "')")
             End If
+            cmdCustomer1.Close()
         Catch Ex As Exception
             CreateTextFile("Errlog_Cust4_" & mStatusCode.ToString() & ".txt", Ex.Message, False)
         End Try
@@ -367,10 +372,11 @@ Partial Public Class frmExportData
             cmdProduct1 = gda.ExecuteDataReader("Select isnull(Dt2,'01-01-2000') as dt from modulename where mcaption='AIOCDLastSyncDt'")
             If cmdProduct1.HasRows Then
                 cmdProduct1.Read()
-                gda.InsertUpdateDeleteRecord("Update modulename set dt2='" & Format(Date.Now, DateFormat) & "'")
+                gda.InsertUpdateDeleteRecord("Update modulename set dt2='" & Format(Date.Now, DateFormat) & "' where mcaption='AIOCDLastSyncDt'")
             Else
                 gda.InsertUpdateDeleteRecord("Insert into modulename(Mcaption,dt2)values('AIOCDLastSyncDt','" & Format(Date.Now, DateFormat) & "')")
             End If
+            cmdProduct1.Close()
 
         Catch Ex As Exception
             CreateTextFile("Errlog_Item4_" & mStatusCode.ToString() & ".txt", Ex.Message, False)

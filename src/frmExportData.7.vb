@@ -136,11 +136,11 @@ Partial Public Class frmExportData
                 If CheckStatusErr() Then
                     'Status  = 400/500 could be Not Connected to Internet
                     CreateTextFile("Errlog_SMan3_" & mStatusCode.ToString() & ".txt", mStrResponse, False)
+                    mCodeInd = ""
                 Else
                     If gFromAccess = False Then
-                        ' The NOT LIKE '%A%' guard keeps a code from getting a second 'A'. When a
-                        ' batch has a status error, mCodeInd is not cleared, so those codes are
-                        ' marked together with the next batch that succeeds.
+                        ' The NOT LIKE '%A%' guard keeps a code from getting a second 'A'. A
+                        ' batch with a status error clears mCodeInd, so its codes stay unmarked.
                         mSqlQuery = "update master set SyncMark =(isnull(SyncMark,'')+'A') where slcd='SM' and code in (" + mCodeInd.Substring(1) + ") and (SyncMark  NOT like '%A%' or SyncMark ='' or SyncMark is null)"
                         gda.InsertUpdateDeleteRecord(mSqlQuery, 0)
                         mCodeInd = ""
@@ -161,6 +161,7 @@ Partial Public Class frmExportData
             Else
                 gda.InsertUpdateDeleteRecord("Insert into modulename(Mcaption,dt3)values('AIOCDLastSyncDt','" + Format(Date.Now, DateFormat) + "')", 0)
             End If
+            lRdr.Close()
 
         Catch ex As Exception
             CreateTextFile("Errlog_SMan4_" & mStatusCode.ToString() & ".txt", ex.Message, False)
@@ -247,8 +248,15 @@ Partial Public Class frmExportData
                 BackgroundWorker1.ReportProgress((100 / lTotalBatch) * i)
 
                 lSrverdt = "CustomerCode|DocumentNumber|DocumentDate|Amount|PendingAmount|AdjustedAmount|DueDate" & vbCrLf
-                mSqlQuery = "select top " & mBatchSize & " * from zzTmpAIOCDDue where CustomerCode > " & lLastCustomerCode & _
-                " order by CustomerCode"
+                ' With ties keeps all bills of the page's last customer together; Access's top
+                ' already returns ties.
+                If gFromAccess = False Then
+                    mSqlQuery = "select top " & mBatchSize & " with ties * from zzTmpAIOCDDue where CustomerCode > " & lLastCustomerCode & _
+                    " order by CustomerCode"
+                Else
+                    mSqlQuery = "select top " & mBatchSize & " * from zzTmpAIOCDDue where CustomerCode > " & lLastCustomerCode & _
+                    " order by CustomerCode"
+                End If
                 lRdr = gda.ExecuteDataReader(mSqlQuery)
                 If lRdr.HasRows Then
                     Do While (lRdr.Read())
@@ -370,7 +378,7 @@ Partial Public Class frmExportData
                 lSrverdt = "ProductCode|Quantity|FreeQuantity|MinQuantity|SchemePercentage|SchemeFrom|SchemeUpto|Remarks" & vbCrLf
 
                 mSqlQuery = "select top " & mBatchSize & " * from zzTmpAIOCDSch where srno > " & lLastCustomerCode & _
-                " "
+                " order by srno"
 
                 lRdr = gda.ExecuteDataReader(mSqlQuery)
                 If lRdr.HasRows Then
@@ -492,7 +500,7 @@ Partial Public Class frmExportData
                  " ,isnull(ac.City,'') as [city],case when a.address<>'' then ( a.address + (case when a.address1<>'' then ', ' + a.address1 else '' end) + (case when a.address2<>'' then ', ' + a.address2 else '' end) " & _
                  " + (case when a.address3<>'' then ', ' + a.address3 else '' end) + (case when ac.PIN <>'' then ' - ' + convert(nvarchar,ac.PIN) else '' end) ) else null end as [addressText] " & _
                  " ,cast((case when a.status='*' then 0 when a.MaxOSAmt > 0 then (case when isnull(zz.OSAmt,0.00) > a.MaxOSAmt then 0  else 1 end ) else 1 end) as bit) as [isRetailerBlocked] " & _
-                 " ,case when a.status='*' then cast(0 as bit) else cast(1 as bit) end as [isActive],isnull(isnull(a.DLNO,a.DLNO1),'') as drugLicense " & _
+                 " ,case when a.status='*' then cast(0 as bit) else cast(1 as bit) end as [isActive],case when isnull(a.DLNO,'')<>'' then a.DLNO else isnull(a.DLNO1,'') end as drugLicense " & _
                  " into zzTmpRETAILIOCust from acm a with(nolock) left join acmextra ac with(nolock) on " & _
                  " (ac.code=a.code and ac.slcd='CL') left join zzTmpCustOsRET zz with(nolock) on (zz.acno=a.code) " & _
                  " where a.slcd='CL' and a.code > 0 and (SyncMark  NOT like '%R%' or SyncMark ='' or SyncMark is null) " & mCorpCondition & " order by convert(int,a.code) ;  drop table zzTmpCustOsRET ;"

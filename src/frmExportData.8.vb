@@ -79,11 +79,11 @@ Partial Public Class frmExportData
             If mQty = 0 Then
                 Exit Sub
             End If
-            If Microsoft.VisualBasic.Left(mTradename, 6) = "CYNODEX" Then
+            If Microsoft.VisualBasic.Left(mTradename, 7) = "CYNODEX" Then
                 mDefSaleOnMrpLess = " or (i.DefSaleOnMrpLess is not null and i.DefSaleOnMrpLess<>'' and isnull(i.DefSaleOnMrpLess,'') not like '%" + Replace(mBranchCode, "'", "''") + "%') "
                 lPicOrPack = ",isnull(i.Pic,'')"
             Else
-                If Microsoft.VisualBasic.Left(mTradename, 6) = "CYNODEX" Or mTradename = "CYNOREX" Or mTradename = "ELNOREL" Then
+                If Microsoft.VisualBasic.Left(mTradename, 7) = "CYNODEX" Or mTradename = "CYNOREX" Or mTradename = "ELNOREL" Then
                     lPicOrPack = ",isnull(i.Pic,'')"
                 Else
                     lPicOrPack = ",isnull(i.Pack,'')"
@@ -94,7 +94,7 @@ Partial Public Class frmExportData
                 ' as an array of objects keyed by column name.
                 lSql = "select isnull(i.Name,'') as [name], c.name as [manufacturerName],null as [description],i.Hsncode as [hsnCode],null as [brand], convert(nvarchar,i.Code) as [distributorItemCode] " _
                     & lPicOrPack & " as [pack],m.name as [packForm],null as [packQuantity],convert(decimal(18,2),isnull(i.Mrp,0)) as [mrp],convert(decimal(18,2),isnull(i.Srate,0)) as [ptr] " _
-                    & " ,convert(int,isnull(i.Clqty,0)) as [stock],case when i.sscm1<>0 then convert(nvarchar,i.sscm1) + '+' + convert(nvarchar,i.sscm2) else null End as [scheme] " _
+                    & " ,convert(int,isnull(" & lTotalQty & ",0)) as [stock],case when i.sscm1<>0 then convert(nvarchar,i.sscm1) + '+' + convert(nvarchar,i.sscm2) else null End as [scheme] " _
                     & " ,case when i.status='*' or i.status='#BAN' or lower(isnull(i.Flag,''))='gift' or isnull(i.name,'') like '*%' " & mNoNarration & mDefSaleOnMrpLess & " then cast(0 as bit) else cast(1 as bit) end as [isActive] " _
                     & ",case when isnull(i.MaxInvQty,0)<0 then ABS(i.MaxInvQty) else NULL End as [minSaleQty],case when isnull(i.MaxInvQty,0)>0 then ABS(i.MaxInvQty) else NULL End as [maxSaleQty] " _
                     & " into zzTmpRETAILIOItem from {0}item i with(nolock) inner join ItemAPISync it with(nolock) on i.code = it.itemc " _
@@ -406,6 +406,8 @@ Partial Public Class frmExportData
                         mPageSize = mPageSize + 3
                     End If
 
+                    ' A batch whose customers had nothing to send still moves the threshold on.
+                    If pg = mPageSize And mJsonStr = "" Then mPageSize = mPageSize + 3
                     pg = pg + 1
                 Loop
             End If
@@ -413,7 +415,9 @@ Partial Public Class frmExportData
             CreateTextFile("Errlog_OS_" & mCaption & ".txt", ex.Message, False)
         Finally
             Me.ProgressBar1.Value = 0
-            ' Runs on both success and failure, so the summary table never outlives the run.
+            ' Runs on both success and failure, so the reader is closed and the summary table
+            ' never outlives the run.
+            If recs IsNot Nothing Then recs.Close()
             DropTable("zzTmpRetailioDue")
         End Try
     End Sub

@@ -78,7 +78,7 @@ Partial Public Class frmExportData
             If gFromAccess = False Then
                 sqlStr = "select convert(nvarchar,a.Code) as [Code],a.Name,isnull(a.address,'') as [Address],isnull(a.Address1,'') as [Address1]  " & _
                       ",isnull(a.Address2,'') as [Address2],case when mobile<>'' then mobile else (case when telephone='' then isnull(telephone1,'') else telephone End) End as [Mobile]  " & _
-                      ",isnull(a.DLNO,isnull(a.DLNO1,'')) as Dlno,a.GSTNo as [Gstno] into zzTmpZOMEDSCust from acm a with(nolock)   " & _
+                      ",case when isnull(a.DLNO,'')<>'' then a.DLNO else isnull(a.DLNO1,'') end as Dlno,a.GSTNo as [Gstno] into zzTmpZOMEDSCust from acm a with(nolock)   " & _
                      "where a.slcd='CL' and a.code > 0 and ( a.DLNO<>'' or a.DLNO1<>'') and (SyncMark  NOT like '%Z%' or SyncMark='' or SyncMark is null)  order by a.code ; "
 
                 ' This cleans the text fields before they go into the payload. Double quotes are
@@ -110,8 +110,13 @@ Partial Public Class frmExportData
                 ' 33, batch 2 reports 67 and batch 3 reports 100.
                 BackgroundWorker1.ReportProgress(100 / i * rc)
 
-                sqlStr = "select top " & l_Qty & " * from zzTmpZOMEDSCust " & _
-                    "where convert(int,code) > " & CustLastId & " order by convert(int,Code)"
+                If gFromAccess = False Then
+                    sqlStr = "select top " & l_Qty & " * from zzTmpZOMEDSCust " & _
+                        "where convert(int,code) > " & CustLastId & " order by convert(int,Code)"
+                Else
+                    sqlStr = "select top " & l_Qty & " * from zzTmpZOMEDSCust " & _
+                        "where val(code)>" & CustLastId & " order by val(code)"
+                End If
                 dt = gda.ExecuteDataTable(sqlStr)
                 If dt.Rows.Count > 0 Then
 
@@ -240,7 +245,7 @@ Partial Public Class frmExportData
             If gFromAccess = False Then
 
 
-                If Strings.Left(mTradename, 6) = "CYNODEX" Or mTradename = "CYNOREX" Then
+                If Strings.Left(mTradename, 7) = "CYNODEX" Or mTradename = "CYNOREX" Then
                     packsize = ",i.Pic as [Pack]"
                 Else
                     packsize = ",i.Pack  as [Pack]"
@@ -304,10 +309,11 @@ Partial Public Class frmExportData
 
                 If CheckStatusErr() = True Then
                     CreateTextFile("ErrlogZOMEDS_Item3_" + mStatusCode.ToString() + ".txt", mStrResponse, False)
-                Else
+                ElseIf gFromAccess = False And Items <> "" Then
                     ' This records the stock just sent so that unchanged items are skipped next
                     ' time. It copies the current item.clqty at the moment of the update, not the
-                    ' value held in the payload.
+                    ' value held in the payload. Access has no QtyZOMEDS and sends every item, and
+                    ' an empty batch has no codes to record.
                     gda.InsertUpdateDeleteRecord("update It set It.QtyZOMEDS = i.clqty from ItemAPISync It inner join item i on It.itemc = i.code  where It.itemc in (" & Items & ")", 0)
                     Items = ""
                 End If
@@ -395,9 +401,16 @@ Partial Public Class frmExportData
             For rc = 1 To i
                 BackgroundWorker1.ReportProgress(100 / i * rc)
 
-                ' The due list is paged by Custcode, the customer number, not by bill number.
-                strqry = "select top " & l_Qty & " * from zzTmpZOMEDSDue " & _
-                     "where convert(int,Custcode) > " & CustLastId & " order by convert(int,Custcode)"
+                ' The due list is paged by Custcode, the customer number, not by bill number. With
+                ' ties keeps all bills of the page's last customer together; Access's top already
+                ' returns ties.
+                If gFromAccess = False Then
+                    strqry = "select top " & l_Qty & " with ties * from zzTmpZOMEDSDue " & _
+                         "where convert(int,Custcode) > " & CustLastId & " order by convert(int,Custcode)"
+                Else
+                    strqry = "select top " & l_Qty & " * from zzTmpZOMEDSDue " & _
+                         "where val(Custcode)>" & CustLastId & " order by val(Custcode)"
+                End If
                 dtoustd = gda.ExecuteDataTable(strqry)
                 If dtoustd.Rows.Count > 0 Then
 

@@ -14,7 +14,7 @@ Public Class AiocdTests
 
     <Fact>
     Public Sub Sync_SendsSixKindsOnceADayAndChangesAgain()
-        Seed("PASS1")
+        Seed("PASS&1#+")
         WithForm(Sub(f)
                      Sync(f)
                      Assert.Equal({"1", "2"}, Received("AIOCD", "Customers").Select(Function(r) r("Code").ToString))
@@ -40,6 +40,22 @@ Public Class AiocdTests
                      Assert.Equal({"40.00", "30.00"}, Received("AIOCD", "Stock").Select(Function(r) r("Closing").ToString))
                      Assert.Equal({"400.00", "100.00"}, Received("AIOCD", "Outstanding").Select(Function(r) r("PendingAmount").ToString))
                  End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Sync_PagesSendEveryCustomerAndEveryBillOfAPagesLastCustomer()
+        Seed("PASS&1#+")
+        ' 3002 customers fill more than one 3000-row page; as text, code 5 would sort after 3999.
+        Query("insert into acm (code, slcd, name, status) select g, 'CL', 'C' || g, '' from generate_series(1001, 3999) g union all select 5, 'CL', 'Five', ''")
+        ' Customer 1 has 401 bills and customer 5 has 200, more than one 500-bill page.
+        Query("insert into billost (acno, vno, slcd, vtype, acamt, osamt, vdt) select case when g <= 400 then 1 else 5 end, 1000 + g, 'CL', 'SB', 10, 10, '2026-11-02' from generate_series(1, 600) g")
+        Query("insert into modulename (mcaption, dt1, dt2) values ('AIOCDLastSyncDt', '2026-01-01', '2026-01-01'), ('OTHER', null, null)")
+        WithForm(Sub(f) Sync(f))
+        ' The run dates are stored in the AIOCDLastSyncDt row only.
+        Assert.Equal(0, Query("select mcaption from modulename where mcaption = 'OTHER' and (dt1 is not null or dt2 is not null)").Rows.Count)
+        Assert.Equal(3002, Received("AIOCD", "Customers").Select(Function(r) r("Code").ToString).Distinct.Count)
+        Assert.Equal(601, Received("AIOCD", "Outstanding").Count)
+        Assert.Equal(601, CInt(Query("select count(*) from billost where osamttpsync = osamt").Rows(0)(0)))
     End Sub
 
     <Fact>

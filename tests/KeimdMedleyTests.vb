@@ -30,6 +30,17 @@ Public Class KeimdMedleyTests
     End Sub
 
     <Fact>
+    Public Sub Sync_SendsEveryKeimdInvoiceOfAPagesLastCustomer()
+        SeedErp("KEIMD")
+        Query("insert into tpsettings (tpname, token, authtoken, mapby) values ('KEIMD', 'http://keimd.test/api', 'keimd-key', 'N')")
+        ' Customer 1 has 701 invoices and customer 55 has 400, more than one 1000-row page.
+        Query("insert into billost (acno, vno, slcd, vtype, acamt, osamt, vdt) select case when g <= 700 then 1 else 55 end, 1000 + g, 'CL', 'SB', 10, 10, '2026-11-02' from generate_series(1, 1100) g")
+        Query("insert into pordercount (ordno, purvno, purvdt, purvtype, ordtype, custordno) select g, 1000 + g, '2026-11-02', 'SB', 'KEI', 'K' || g from generate_series(1, 1100) g")
+        WithForm(Sub(f) Sync(f))
+        Assert.Equal(1101, Received("KEIMD", "syncoutstandingDetails").Count)
+    End Sub
+
+    <Fact>
     Public Sub Sync_WithWrongKeimdKeyLogsAndMarksNothing()
         SeedErp("KEIMD")
         Query("insert into tpsettings (tpname, token, authtoken, mapby) values ('KEIMD', 'http://keimd.test/api', 'wrong-key', 'N')")
@@ -50,7 +61,7 @@ Public Class KeimdMedleyTests
                      Sync(f)
                  End Sub)
         Assert.Equal({"1", "55"}, Received("MEDLEY", "get-customer").Select(Function(r) r("Code").ToString))
-        Assert.Equal("11|20.50", String.Join("|", {"Code", "Mrp"}.Select(Function(k) Assert.Single(Received("MEDLEY", "get-product"))(k).ToString)))
+        Assert.Equal("11|20.50|12.00|Tablet", String.Join("|", {"Code", "Mrp", "Igstper", "Category"}.Select(Function(k) Assert.Single(Received("MEDLEY", "get-product"))(k).ToString)))
         Assert.Equal("Y|Y", String.Join("|", Query("select syncmark from acm order by code").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)))
         Assert.Equal(40D, CDec(Query("select qtymedley from itemapisync").Rows(0)(0)))
         ' The panel saves MapBy 'Y' for MEDLEY, so the code keeps each request and response.

@@ -5,7 +5,7 @@ Public Class OgTests
         Query("insert into tpsettings (tpname, token, userid, pword, authtoken, mapby) values ('OG', 'http://og.test', 'og@dist.in', '" & lPassword & "', '', 'N')")
         Query("insert into acm (code, slcd, name, trimname, altercode, address, mobile, dlno, statecode, crlimitlock, crlimit, maxosamt, status, dlexpiry) values " &
               "(1, 'CL', 'Apex Pharma', 'APEX', 'A1', 'Main Rd', '900', 'DL1', 'MH', 30, 5000, 0, '', null)")
-        Query("insert into master (code, slcd, name, trimname, mobile, status) values (8, 'SM', 'Raj', 'RAJ', '98', '')")
+        Query("insert into master (code, slcd, name, trimname, mobile, pwd, status) values (8, 'SM', 'Raj', 'RAJ', '98', 'raj-pw', '')")
         Query("insert into company (code, name) values (7, 'Cipla')")
         Query("insert into item (code, name, compname, compcode, pack, mrp, prate, srate, costrate, clqty, sscm1, sscm2, box, maxinvqty) values (11, 'Paracip', 'Cipla', 7, '10s', 20.5, 12, 15, 11, 40, 10, 1, 10, 0)")
         Query("insert into billost (acno, vno, slcd, vtype, acamt, osamt, vdt, duedate) values (1, 501, 'CL', 'SB', 1000, 400, '2026-11-02', '2026-12-02')")
@@ -22,7 +22,8 @@ Public Class OgTests
         Dim lProduct = Assert.Single(Received("OG", "ProductSync"))
         Assert.Equal("11", lProduct("Stk_Prod_code").ToString)
         Assert.Equal(40, CInt(lProduct("stock")("Qty")))
-        Assert.Equal("RAJ8", Assert.Single(Received("OG", "SalesmanSync"))("Login_Name").ToString)
+        ' The salesman's own password goes, not one built from the login name.
+        Assert.Equal("RAJ8|raj-pw", String.Join("|", {"Login_Name", "password"}.Select(Function(k) Assert.Single(Received("OG", "SalesmanSync"))(k).ToString)))
         Assert.Equal("GST/501", Assert.Single(Received("OG", "UpdateOGInvoiceNo"))("InvoiceNo").ToString)
         Assert.Equal("O", Query("select syncmark from acm").Rows(0)(0))
         Assert.Equal("O", Query("select syncmark from master").Rows(0)(0))

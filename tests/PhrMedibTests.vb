@@ -50,4 +50,16 @@ Public Class PhrMedibTests
         Assert.Equal("11|Paracip|40.00|10.00+1.00|20.50|Tablet|3004", String.Join("|", {"Code", "Name", "Qty", "Scheme", "Mrp", "Category", "HSNCode"}.Select(Function(k) lProduct(k).ToString)))
         Assert.Equal(40D, CDec(Query("select qtymedib from itemapisync").Rows(0)(0)))
     End Sub
+
+    <Fact>
+    Public Sub Sync_SendsOnlyTheChangedMedibItemPastTheFirstBatch()
+        SeedErp("MEDIB")
+        Query("insert into tpsettings (tpname, websync, token, authtoken, mapby) values ('MEDIB', 'http://medib.test', '', 'medib-key', 'N')")
+        ' 2001 items were sent before; only the last by code has changed since.
+        Query("insert into item (code, name, clqty) select g, 'Item ' || g, 5 from generate_series(1001, 3000) g")
+        Query("insert into itemapisync (itemc, qtymedib) select code, clqty from item")
+        Query("update item set clqty = 6 where code = 3000")
+        WithForm(Sub(f) Sync(f))
+        Assert.Equal("3000", Assert.Single(Received("MEDIB", "productInventory"))("Code").ToString)
+    End Sub
 End Class

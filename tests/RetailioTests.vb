@@ -39,6 +39,18 @@ Public Class RetailioTests
                      Assert.Equal({"11", "12", "11"}, Received("RETAILIO", "product").Select(Function(r) CStr(r("distributorItemCode"))))
                  End Sub)
     End Sub
+
+    <Fact>
+    Public Sub Sync_SendsStockLessItsPercentageAndTheTradeNamesPackAndBranchRule()
+        Seed()
+        Query("update tpsettings set admindbname = 'AlnodorHO', stocklessper = 10")
+        Query("insert into modulename (mcaption, mvalue) values ('TRADENAME', 'CYNODEX')")
+        Query("insert into control (branchcode, compname1, keimedcode) values ('B1', 'City Distributors', '0')")
+        Query("update item set pic = 'Strip', defsaleonmrpless = 'B2' where code = 11")
+        WithForm(Sub(f) Sync(f))
+        Dim lProduct = Received("RETAILIO", "product")(0)
+        Assert.Equal("11|36|Strip|False", String.Join("|", {"distributorItemCode", "stock", "pack", "isActive"}.Select(Function(k) lProduct(k).ToString)))
+    End Sub
 End Class
 
 ''' <summary>A refused token: the code's Errlog is written and nothing is marked.</summary>

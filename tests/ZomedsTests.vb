@@ -32,4 +32,16 @@ Public Class ZomedsTests
                      Assert.Equal("40.00|", String.Join("|", Query("select qtyzomeds from itemapisync order by itemc").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)))
                  End Sub)
     End Sub
+
+    <Fact>
+    Public Sub Sync_SendsTheSecondLicenceAndEveryBillOfADueListPagesLastCustomer()
+        ResetDatabase("ZOMEDS")
+        Query("insert into tpsettings (tpname, storeid, authtoken, token, mapby) values ('ZOMEDSInventory', 'D100', 'http://zomeds.test/inventory', 'zomeds-inventory-token', 'N'), ('ZOMEDSCustomer', 'D100', 'http://zomeds.test/customer', 'zomeds-customer-token', 'N'), ('ZOMEDSDuelist', 'D100', 'http://zomeds.test/duelist', 'zomeds-duelist-token', 'N')")
+        Query("insert into acm (code, slcd, name, dlno, dlno1) values (1, 'CL', 'Apex', '', 'DL9'), (2, 'CL', 'Care', 'DL2', '')")
+        ' Customer 1 has 400 bills and customer 2 has 200, more than one 500-bill page.
+        Query("insert into billost (acno, vno, slcd, vtype, acamt, osamt, vdt) select case when g <= 400 then 1 else 2 end, g, 'CL', 'SB', 10, 10, '2026-11-02' from generate_series(1, 600) g")
+        WithForm(Sub(f) Sync(f))
+        Assert.Equal({"1|DL9", "2|DL2"}, Received("ZOMEDS", "customerDetail").Select(Function(r) r("Code").ToString & "|" & r("Dlno").ToString))
+        Assert.Equal(200, Received("ZOMEDS", "outstandingDetail").Where(Function(r) r("Custcode").ToString = "2").Select(Function(r) r("Billno").ToString).Distinct.Count)
+    End Sub
 End Class

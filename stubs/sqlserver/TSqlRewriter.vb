@@ -214,13 +214,17 @@ Namespace Global.System.Data.OleDb
             End If
         End Sub
 
-        ''' <summary>top N becomes limit N after the query's order by.</summary>
+        ''' <summary>top N becomes limit N after the query's order by; top N with ties becomes fetch first N rows with ties.</summary>
         Public Overrides Sub Visit(ByVal node As QuerySpecification)
             If node.TopRowFilter Is Nothing Then Return
             AddEdit(node.TopRowFilter, Function() "")
             Dim lEnd As Integer = node.StartOffset + node.FragmentLength
             If node.OrderByClause IsNot Nothing Then lEnd = Math.Max(lEnd, node.OrderByClause.StartOffset + node.OrderByClause.FragmentLength)
-            AddEdit(lEnd, 0, Function() " limit " & Render(node.TopRowFilter.Expression))
+            If node.TopRowFilter.WithTies Then
+                AddEdit(lEnd, 0, Function() " fetch first " & Render(node.TopRowFilter.Expression) & " rows with ties")
+            Else
+                AddEdit(lEnd, 0, Function() " limit " & Render(node.TopRowFilter.Expression))
+            End If
         End Sub
 
         Public Overrides Sub Visit(ByVal node As ConvertCall)
