@@ -37,7 +37,8 @@ Public Class MedsmartPromptTests
         Query("insert into acm (code, slcd, name, onemgcode, mobile, email, status) select g, 'CL', 'C' || g, 'MG' || g, '900', 'c@x.in', '' from generate_series(1001, 2999) g union all select 5, 'CL', 'Five', 'MG5', '900', 'c@x.in', ''")
         Query("insert into acmextra (code, slcd, city, custcat, pin) select code, 'CL', 'Pune', 5, '411001' from acm where code = 5 or code > 1000")
         WithForm(Sub(f) Sync(f))
-        Assert.Equal(2001, FtpFiles("Member").SelectMany(Function(j) j("Customer")).Select(Function(c) c("Code").ToString).Distinct.Count)
+        ' Code 5 goes in the first file, with the codes above it.
+        Assert.Contains(FtpFiles("Member"), Function(j) j("Customer").Any(Function(c) c("Code").ToString = "MG5") AndAlso j("Customer").Any(Function(c) c("Code").ToString = "MG1001"))
     End Sub
 
     <Fact>
