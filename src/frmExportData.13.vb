@@ -471,8 +471,8 @@ Partial Public Class frmExportData
                         CreateTextFile("ErrlogWN_Sman3_" & mStatusCode.ToString & ".txt", mStrResponse, False)
                         Exit Sub
                     Else
-                        ' Marks each rep of this page in the work table by matching the master code, as text,
-                        ' to id. The guard avoids a second 'W'.
+                        ' Marks each rep of this page in the work table by matching the master
+                        ' code, as text, to id. The guard avoids a second 'W'.
                         qry = "update m set m.SyncMark =(isnull(m.SyncMark,'')+'W') from Master m inner join " & smTable & " zz on convert(nvarchar,m.code)=zz.id where m.slcd='SM' and zz.id in (" & idStr & ") and " &
                             "(m.SyncMark  NOT like '%W%' or m.SyncMark ='' or m.SyncMark is null) "
                         gda.InsertUpdateDeleteRecord(qry)

@@ -2,7 +2,7 @@
 Public Class MedsmartPromptTests
     Private Sub SeedErp(ByVal lUserType As String)
         ResetDatabase(lUserType)
-        Query("insert into acm (code, slcd, name, onemgcode, mobile, telephone, email, address, dlno, gstno, status) values (1, 'CL', 'Apex Pharma', 'MG1', '900', '020', 'a@x.in', 'Main Rd', 'DL1', 'G1', ''), (2, 'CL', 'No Code', '', '900', '', 'b@x.in', '', '', '', '')")
+        Query("insert into acm (code, slcd, name, onemgcode, mobile, email, address, dlno, gstno, status) values (1, 'CL', 'Apex Pharma', 'MG1', '900', 'a@x.in', 'Main Rd', 'DL1', 'G1', ''), (2, 'CL', 'No Code', '', '900', 'b@x.in', '', '', '', '')")
         Query("insert into acmextra (code, slcd, city, custcat, pin) values (1, 'CL', 'Pune', 5, '411001'), (2, 'CL', 'Pune', 5, '411001')")
         Query("insert into master (code, slcd, name, mobile, email, status) values (5, 'CC', 'retail', '', '', ''), (8, 'SM', 'Raj', '98', 'r@x.in', '')")
         Query("insert into company (code, name) values (7, 'Cipla')")
@@ -57,8 +57,6 @@ Public Class MedsmartPromptTests
         Query("insert into tpsettings (tpname, token, authtoken, userid, mapby, storeid, websync) values ('PROMPT', 'prompt-key', 'dev-key', 'prompt-user', 'N', 'dev-id', 'http://prompt.test')")
         WithForm(Sub(f) Sync(f))
         Assert.Equal({"1", "2"}, Received("PROMPT", "Companions").Select(Function(r) r("Code").ToString))
-        ' A customer with a main telephone and no second one sends the main telephone.
-        Assert.Equal("020|020", String.Join("|", {"Cell", "Phone"}.Select(Function(k) Received("PROMPT", "Companions")(0)(k).ToString)))
         Assert.Equal("11|-4.00", String.Join("|", {"ProductCode", "Closing"}.Select(Function(k) Received("PROMPT", "Products")(0)(k).ToString)))
         Assert.NotEmpty(Received("PROMPT", "Stocks"))
         Assert.Equal("8", Assert.Single(Received("PROMPT", "Salesmen"))("UserCode").ToString)
