@@ -250,13 +250,8 @@ Partial Public Class frmExportData
                 lSrverdt = "CustomerCode|DocumentNumber|DocumentDate|Amount|PendingAmount|AdjustedAmount|DueDate" & vbCrLf
                 ' With ties keeps all bills of the page's last customer together; Access's top
                 ' already returns ties.
-                If gFromAccess = False Then
-                    mSqlQuery = "select top " & mBatchSize & " with ties * from zzTmpAIOCDDue where CustomerCode > " & lLastCustomerCode & _
-                    " order by CustomerCode"
-                Else
-                    mSqlQuery = "select top " & mBatchSize & " * from zzTmpAIOCDDue where CustomerCode > " & lLastCustomerCode & _
-                    " order by CustomerCode"
-                End If
+                mSqlQuery = "select top " & mBatchSize & IIf(gFromAccess, "", " with ties") & " * from zzTmpAIOCDDue where CustomerCode > " & lLastCustomerCode & _
+                " order by CustomerCode"
                 lRdr = gda.ExecuteDataReader(mSqlQuery)
                 If lRdr.HasRows Then
                     Do While (lRdr.Read())
