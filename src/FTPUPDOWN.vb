@@ -1,8 +1,6 @@
 Imports System.IO
-Imports System.IO.MemoryStream
 Imports System.Net
 Imports System.Net.Security
-Imports System.Security.Cryptography.X509Certificates
 
 ''' <summary>
 ''' Callers set these shared FTP settings before calling any routine here; every request reads them

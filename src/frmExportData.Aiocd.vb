@@ -1,7 +1,3 @@
-Imports System.Security.Cryptography
-Imports System.Web.Script.Serialization
-Imports Newtonsoft.Json
-
 Partial Public Class frmExportData
     Inherits System.Windows.Forms.Form
 

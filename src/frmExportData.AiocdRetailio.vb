@@ -1,6 +1,3 @@
-Imports System.ComponentModel
-Imports System.Text.RegularExpressions
-Imports Newtonsoft.Json
 Imports System.Data.OleDb
 
 Partial Public Class frmExportData

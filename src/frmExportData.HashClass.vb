@@ -1,7 +1,3 @@
-Imports System.Data.OleDb
-Imports Newtonsoft.Json
-Imports System.Web.Script.Serialization
-
 Partial Public Class frmExportData
     Inherits System.Windows.Forms.Form
 

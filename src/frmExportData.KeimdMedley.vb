@@ -1,10 +1,4 @@
-Imports System.Data.OleDb
-Imports System.Security.Cryptography
-Imports System.ComponentModel
 Imports Newtonsoft.Json
-Imports System.Web
-Imports System.Text.RegularExpressions
-Imports System.Web.Script.Serialization
 
 Partial Public Class frmExportData
     Inherits System.Windows.Forms.Form

@@ -1,6 +1,4 @@
 Imports Newtonsoft.Json
-Imports System.Data.OleDb
-Imports System.Data.SqlClient
 Partial Public Class frmExportData
     Inherits System.Windows.Forms.Form
 

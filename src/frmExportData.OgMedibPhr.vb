@@ -1,9 +1,4 @@
-Imports System.Web.Script.Serialization
-Imports System.Threading
-Imports Newtonsoft
 Imports Newtonsoft.Json
-Imports System.Data.OleDb
-Imports System.ComponentModel
 
 Partial Public Class frmExportData
     Inherits System.Windows.Forms.Form

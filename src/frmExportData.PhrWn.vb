@@ -1,7 +1,3 @@
-Imports Newtonsoft.Json
-Imports System.Data.SqlClient
-Imports System.Xml
-
 Partial Public Class frmExportData
     Inherits System.Windows.Forms.Form
 

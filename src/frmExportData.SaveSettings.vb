@@ -1,9 +1,3 @@
-Imports System.Data.SqlClient
-Imports System.Drawing.Printing
-Imports Newtonsoft
-Imports Newtonsoft.Json
-Imports System.Web.Script.Serialization
-
 Partial Public Class frmExportData
     Inherits System.Windows.Forms.Form
 

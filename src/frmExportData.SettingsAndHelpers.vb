@@ -1,15 +1,7 @@
 Imports System.Data.OleDb
-Imports System.Data.SqlClient
 Imports System.IO
-Imports System.Threading
-Imports Newtonsoft.Json
-Imports System.Web.Script.Serialization
 Imports Microsoft.Win32
 Imports System.Net
-Imports System.Configuration
-Imports MiriVik.Form_WN_Online
-Imports MiriVik.SharedClass
-Imports System.Net.Mail
 Imports System.Net.NetworkInformation
 
 Partial Public Class frmExportData

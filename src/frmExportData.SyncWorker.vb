@@ -1,14 +1,5 @@
 Imports System.Data.OleDb
-Imports System.ComponentModel
-Imports System.Net.Sockets
-Imports System.IO.Ports
-Imports System.Security.Cryptography
-Imports System.Data.SqlClient
-Imports Newtonsoft.Json
 Imports System.IO
-Imports System.Web.Script.Serialization
-Imports Newtonsoft.Json.Linq
-Imports System.Web
 
 Partial Public Class frmExportData
     Inherits System.Windows.Forms.Form

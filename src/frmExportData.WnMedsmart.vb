@@ -1,7 +1,4 @@
-Imports System.ComponentModel
 Imports Newtonsoft.Json
-Imports System.Net.Mail
-Imports System.IO
 Imports System.Data.OleDb
 
 Partial Public Class frmExportData

@@ -1,8 +1,5 @@
 Imports Newtonsoft.Json.Linq
-Imports System.Security.Cryptography
-Imports System.ComponentModel
 Imports Newtonsoft.Json
-Imports System.Data.OleDb
 Partial Public Class frmExportData
     Inherits System.Windows.Forms.Form
 

@@ -1,14 +1,4 @@
 Imports System.Data.OleDb
-Imports System.Data.SqlClient
-Imports System.Web.UI
-Imports System.Threading
-Imports System.Windows.Forms.VisualStyles.VisualStyleElement.TrackBar
-Imports Newtonsoft.Json
-
-
-Imports Newtonsoft.Json.Linq
-Imports System.Web.Script.Serialization
-
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class frmExportData
