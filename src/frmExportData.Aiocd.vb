@@ -221,7 +221,7 @@ Partial Public Class frmExportData
         Dim mCount As Integer
         Dim mQry As String
         Dim mDtlastupdate As Date
-        Dim mTmpItemC As String
+        Dim lNolock As String
 
         mRecordCount = 0
         mBatchSize = 1000
@@ -259,16 +259,16 @@ Partial Public Class frmExportData
                 ' need it to hold the last quantity sent.
                 gda.InsertUpdateDeleteRecord("IF NOT EXISTS (SELECT 1 FROM SYS.COLUMNS WHERE OBJECT_ID = OBJECT_ID(N'[dbo].[ItemAPISync]') AND name = 'QtyAIOCD') " &
                                       " BEGIN ALTER TABLE [dbo].[ItemAPISync] ADD QtyAIOCD decimal(18,2) END ")
-                mTmpItemC = "with (nolock)"
+                lNolock = "with (nolock)"
                 ' Gives every item a row in ItemAPISync. New items start with a null QtyAIOCD, so
                 ' the null test below selects them.
                 gda.InsertUpdateDeleteRecord("insert into ItemAPISync (itemc) select code from item with (nolock) where code > 0 and code not in(select itemc from ItemAPISync) ")
                 ' Products are sent when the closing quantity differs from the last quantity sent,
                 ' or when none was sent yet. This method does not update QtyAIOCD; only
                 ' UploadStock does.
-                mCount = gda.GetRecordsCount("Select count(*) from item i " & mTmpItemC & " inner join ItemAPISync it on i.code = it.itemc where i.code > 0 and (i.clqty <> it.QtyAIOCD or it.QtyAIOCD is null)")
+                mCount = gda.GetRecordsCount("Select count(*) from item i " & lNolock & " inner join ItemAPISync it on i.code = it.itemc where i.code > 0 and (i.clqty <> it.QtyAIOCD or it.QtyAIOCD is null)")
             Else
-                mCount = gda.GetRecordsCount("Select count(*) from item " & mTmpItemC & " where code > 0")
+                mCount = gda.GetRecordsCount("Select count(*) from item " & lNolock & " where code > 0")
             End If
 
             If mCount = 0 Then Exit Sub
@@ -393,7 +393,7 @@ Partial Public Class frmExportData
         Dim mFetchItemC As Long
         Dim mCount As Integer
         Dim mQry As String
-        Dim mTmpItemC As String
+        Dim lNolock As String
         Dim mAllItemC As String
 
         mCount = 0
@@ -415,12 +415,12 @@ Partial Public Class frmExportData
 
         Try
             If gFromAccess = False Then
-                mTmpItemC = "with(nolock)"
+                lNolock = "with(nolock)"
                 ' On SQL Server, a null QtyAIOCD counts as changed. On Access, every item with
                 ' positive stock is counted and sent on each call.
-                mCount = gda.GetRecordsCount("Select count(*) from item i " & mTmpItemC & " inner join ItemAPISync it on i.code = it.itemc where i.code > 0 and (i.clqty <> isnull(it.QtyAIOCD,0) or it.QtyAIOCD is null)")
+                mCount = gda.GetRecordsCount("Select count(*) from item i " & lNolock & " inner join ItemAPISync it on i.code = it.itemc where i.code > 0 and (i.clqty <> isnull(it.QtyAIOCD,0) or it.QtyAIOCD is null)")
             Else
-                mCount = gda.GetRecordsCount("Select count(*) from item " & mTmpItemC & " where code > 0 and Clqty > 0 ")
+                mCount = gda.GetRecordsCount("Select count(*) from item " & lNolock & " where code > 0 and Clqty > 0 ")
             End If
 
             If mCount = 0 Then Exit Sub
@@ -432,7 +432,7 @@ Partial Public Class frmExportData
             DropTable("zzTmpAIOCDStock")
 
             If gFromAccess = False Then
-                mQry = "select i.code as [ProductCode],i.name as [ProductName],i.Pack as [ProductPack],i.UPCCode as [UPC],i.Clqty as [Closing]  into zzTmpAIOCDStock from Item i " & mTmpItemC & " inner join ItemAPISync it on i.code = it.itemc where i.code > 0 and (i.clqty <> isnull(it.QtyAIOCD,0) or it.QtyAIOCD is null) order by i.code;    update zzTmpAIOCDStock set  ProductName = REPLACE(ProductName,'|','') ,ProductPack = REPLACE(ProductPack,'|','') "
+                mQry = "select i.code as [ProductCode],i.name as [ProductName],i.Pack as [ProductPack],i.UPCCode as [UPC],i.Clqty as [Closing]  into zzTmpAIOCDStock from Item i " & lNolock & " inner join ItemAPISync it on i.code = it.itemc where i.code > 0 and (i.clqty <> isnull(it.QtyAIOCD,0) or it.QtyAIOCD is null) order by i.code;    update zzTmpAIOCDStock set  ProductName = REPLACE(ProductName,'|','') ,ProductPack = REPLACE(ProductPack,'|','') "
             Else
                 mQry = "select i.code as [ProductCode],i.name as [ProductName],i.Pack as [ProductPack],'' as [UPC],i.Clqty as [Closing] " & _
                     " into zzTmpAIOCDStock from Item i where i.code > 0 and i.Clqty > 0 order by i.code  "

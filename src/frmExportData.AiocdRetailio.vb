@@ -9,7 +9,7 @@ Partial Public Class frmExportData
     Private Sub UploadSalesMan(ByVal lUrlSaleSMan As String)
 
         Dim mSqlQuery As String
-        Dim lSrverdt As String
+        Dim lServerData As String
         Dim mReportData As String = ""
         Dim lRdr As OleDbDataReader
         Dim mTotalRows As Integer = 0
@@ -100,12 +100,12 @@ Partial Public Class frmExportData
                 ' Progress is reported in percent, e.g. 4 batches report 25, 50, 75 and 100.
                 BackgroundWorker1.ReportProgress((100 / lTotalBatch) * i)
 
-                lSrverdt = "UserCode|UserName|Mobile|Email|UserType|Locked" & vbCrLf
+                lServerData = "UserCode|UserName|Mobile|Email|UserType|Locked" & vbCrLf
                 mSqlQuery = "select top " & mBatchSize & " * from zzTmpAIOCDSman where UserCode>" & lLastUserCode & " order by UserCode"
                 lRdr = gda.ExecuteDataReader(mSqlQuery)
                 If lRdr.HasRows Then
                     Do While (lRdr.Read())
-                        lSrverdt = lSrverdt & _
+                        lServerData = lServerData & _
                             lRdr("UserCode").ToString + "|" + lRdr("UserName").ToString + "|" + lRdr("Mobile").ToString + "|" + _
                             lRdr("Email").ToString + "|" + lRdr("UserType").ToString + "|" + lRdr("Locked").ToString + vbCrLf
 
@@ -118,10 +118,10 @@ Partial Public Class frmExportData
                 End If
                 lRdr.Close()
 
-                mReportData = lSrverdt
+                mReportData = lServerData
 
                 If mReportData <> "" Then
-                    mStrResponse = PostRequest(lUrlSaleSMan, lSrverdt, "AIOCD")
+                    mStrResponse = PostRequest(lUrlSaleSMan, lServerData, "AIOCD")
                     If isErrAIOCD Then
                         ' When isErrAIOCD is set, the batch text is saved under the batch number,
                         ' e.g. UploadSman_AIOCD3.txt for batch 3.
@@ -175,16 +175,16 @@ Partial Public Class frmExportData
     Private Sub UploadOutstanding(ByVal lUrlOutStanding As String)
 
         Dim mSqlQuery As String
-        Dim lSrverdt As String
+        Dim lServerData As String
         Dim mReportData As String
         Dim lRdr As OleDbDataReader
         Dim mTotalRows As Integer = 0
         Dim lTotalBatch As Integer = 0
         Dim i, mBatchSize As Integer
         Dim lLastCustomerCode As Long = 0
-        Dim lissuceed As Boolean = True
+        Dim lSucceeded As Boolean = True
 
-        Dim mWith As String
+        Dim lNolock As String
 
         mBatchSize = 500
 
@@ -203,18 +203,18 @@ Partial Public Class frmExportData
 
         Try
             If gFromAccess = False Then
-                ' On Access, mWith stays Nothing, which concatenates as an empty string, so the
+                ' On Access, lNolock stays Nothing, which concatenates as an empty string, so the
                 ' same SQL text serves both databases.
-                mWith = "with (nolock)"
+                lNolock = "with (nolock)"
             End If
 
             'mark changed outstanding rows with OSAmtTPSync = -999 so that they are uploaded to cloud
             gda.InsertUpdateDeleteRecord("update Billost set OSAmtTPSync = -999 where slcd = 'CL' " & _
             " and vtype in ('SB','SR','CN','DN','BC','RQ') and (osAmt <> OSAmtTPSync or OSAmtTPSync is null) " & _
-            " and Acno in (select code from Acm " & mWith & " where left(name,1) <> '~' and Slcd = 'CL' )", 0)
+            " and Acno in (select code from Acm " & lNolock & " where left(name,1) <> '~' and Slcd = 'CL' )", 0)
 
 
-            mTotalRows = gda.GetRecordsCount("Select count(*) from billost " & mWith & " where [slcd]='CL' and [OSAmtTPSync]=-999")
+            mTotalRows = gda.GetRecordsCount("Select count(*) from billost " & lNolock & " where [slcd]='CL' and [OSAmtTPSync]=-999")
 
             lTotalBatch = mTotalRows / mBatchSize
             If lTotalBatch < (mTotalRows / mBatchSize) Then
@@ -244,7 +244,7 @@ Partial Public Class frmExportData
 
                 BackgroundWorker1.ReportProgress((100 / lTotalBatch) * i)
 
-                lSrverdt = "CustomerCode|DocumentNumber|DocumentDate|Amount|PendingAmount|AdjustedAmount|DueDate" & vbCrLf
+                lServerData = "CustomerCode|DocumentNumber|DocumentDate|Amount|PendingAmount|AdjustedAmount|DueDate" & vbCrLf
                 ' With ties keeps all bills of the page's last customer together; Access's top
                 ' already returns ties.
                 mSqlQuery = "select top " & mBatchSize & IIf(gFromAccess, "", " with ties") & " * from zzTmpAIOCDDue where CustomerCode > " & lLastCustomerCode & _
@@ -253,7 +253,7 @@ Partial Public Class frmExportData
                 If lRdr.HasRows Then
                     Do While (lRdr.Read())
 
-                        lSrverdt = lSrverdt & _
+                        lServerData = lServerData & _
                             lRdr("CustomerCode").ToString + "|" + _
                             lRdr("DocumentNumber").ToString + "|" + _
                             CDate(lRdr("DocumentDate").ToString).ToString(DateFormat) + "|" + _
@@ -269,7 +269,7 @@ Partial Public Class frmExportData
                 End If
                 lRdr.Close()
 
-                mReportData = lSrverdt
+                mReportData = lServerData
 
                 If mReportData <> "" Then
                     mStrResponse = PostRequest(lUrlOutStanding, mReportData, "AIOCD")
@@ -281,13 +281,13 @@ Partial Public Class frmExportData
 
                 If CheckStatusErr() Then
                     CreateTextFile("Errlog_Due3_" & mStatusCode.ToString() & ".txt", mStrResponse, False)
-                    lissuceed = False
+                    lSucceeded = False
                     Exit For
                 End If
 
             Next i
 
-            If lissuceed Then
+            If lSucceeded Then
                 ' Rows are set back to their current osAmt only when every batch posted without a
                 ' status error. After any failure, all -999 rows are sent again on the next run.
                 gda.InsertUpdateDeleteRecord("update Billost set OSAmtTPSync = osAmt where OSAmtTPSync = -999 ", 0)
@@ -309,14 +309,14 @@ Partial Public Class frmExportData
     Private Sub UploadSchemeOffers(ByVal lUrlScheme As String)
 
         Dim mSqlQuery As String
-        Dim lSrverdt As String
+        Dim lServerData As String
         Dim mReportData As String
         Dim lRdr As OleDbDataReader
         Dim mTotalRows As Integer = 0
         Dim lTotalBatch As Integer = 0
         Dim i, mBatchSize As Integer
         Dim lLastCustomerCode As Long = 0
-        Dim mWith As String
+        Dim lNolock As String
 
 
         mBatchSize = 500
@@ -336,10 +336,10 @@ Partial Public Class frmExportData
 
         Try
             If gFromAccess = False Then
-                mWith = " with(nolock) "
+                lNolock = " with(nolock) "
             End If
 
-            mTotalRows = gda.GetRecordsCount("Select count(*) from fifo " & mWith & " where scm1<>0 ")
+            mTotalRows = gda.GetRecordsCount("Select count(*) from fifo " & lNolock & " where scm1<>0 ")
 
             lTotalBatch = mTotalRows / mBatchSize
             If lTotalBatch < (mTotalRows / mBatchSize) Then
@@ -353,7 +353,7 @@ Partial Public Class frmExportData
                 Exit Sub
             End If
 
-            mSqlQuery = "select itemc as [ProductCode],scm1 as [Quantity],scm2 as [FreeQuantity],0 as [MinQuantity]  ,'' as [SchemePercentage],'' as [SchemeFrom],'' as [SchemeUpto],'' as [Remarks]  into zzTmpAIOCDSch  from fifo " & mWith & " where scm1<>0 order by Itemc ;"
+            mSqlQuery = "select itemc as [ProductCode],scm1 as [Quantity],scm2 as [FreeQuantity],0 as [MinQuantity]  ,'' as [SchemePercentage],'' as [SchemeFrom],'' as [SchemeUpto],'' as [Remarks]  into zzTmpAIOCDSch  from fifo " & lNolock & " where scm1<>0 order by Itemc ;"
 
 
             gda.InsertUpdateDeleteRecord(mSqlQuery, 0)
@@ -367,7 +367,7 @@ Partial Public Class frmExportData
             For i = 1 To lTotalBatch
 
                 BackgroundWorker1.ReportProgress((100 / lTotalBatch) * i)
-                lSrverdt = "ProductCode|Quantity|FreeQuantity|MinQuantity|SchemePercentage|SchemeFrom|SchemeUpto|Remarks" & vbCrLf
+                lServerData = "ProductCode|Quantity|FreeQuantity|MinQuantity|SchemePercentage|SchemeFrom|SchemeUpto|Remarks" & vbCrLf
 
                 mSqlQuery = "select top " & mBatchSize & " * from zzTmpAIOCDSch where srno > " & lLastCustomerCode & _
                 " order by srno"
@@ -375,7 +375,7 @@ Partial Public Class frmExportData
                 lRdr = gda.ExecuteDataReader(mSqlQuery)
                 If lRdr.HasRows Then
                     Do While (lRdr.Read())
-                        lSrverdt = lSrverdt & _
+                        lServerData = lServerData & _
                                    lRdr("ProductCode").ToString + "|" + _
                                    lRdr("Quantity").ToString + "|" + _
                                    lRdr("FreeQuantity").ToString + "|" + _
@@ -390,7 +390,7 @@ Partial Public Class frmExportData
                 End If
                 lRdr.Close()
 
-                mReportData = lSrverdt
+                mReportData = lServerData
 
                 If mReportData <> "" Then
                     mStrResponse = PostRequest(lUrlScheme, mReportData, "AIOCD")

@@ -98,7 +98,7 @@ Partial Class frmExportData
         Me.txtTradeRate_MedsMart = New System.Windows.Forms.NumericUpDown()
         Me.Label33 = New System.Windows.Forms.Label()
         Me.txtDistRate_Medsmart = New System.Windows.Forms.NumericUpDown()
-        Me.txtInstitunalRate_Medsmart = New System.Windows.Forms.NumericUpDown()
+        Me.txtInstitutionalRate_Medsmart = New System.Windows.Forms.NumericUpDown()
         Me.Label31 = New System.Windows.Forms.Label()
         Me.txtUName_MedSmart = New System.Windows.Forms.TextBox()
         Me.Label27 = New System.Windows.Forms.Label()
@@ -110,7 +110,7 @@ Partial Class frmExportData
         Me.Label29 = New System.Windows.Forms.Label()
         Me.txtVendor_Medsmart = New System.Windows.Forms.TextBox()
         Me.Label30 = New System.Windows.Forms.Label()
-        Me.txtDistributorRate_MedsMart = New System.Windows.Forms.Label()
+        Me.lblDistributorRate_MedsMart = New System.Windows.Forms.Label()
         Me.Gb_PROMPT = New System.Windows.Forms.GroupBox()
         Me.Txt_DeveloperKey = New System.Windows.Forms.TextBox()
         Me.Label32 = New System.Windows.Forms.Label()
@@ -149,7 +149,7 @@ Partial Class frmExportData
         Me.Gb_MedsMart.SuspendLayout
         CType(Me.txtTradeRate_MedsMart,System.ComponentModel.ISupportInitialize).BeginInit
         CType(Me.txtDistRate_Medsmart,System.ComponentModel.ISupportInitialize).BeginInit
-        CType(Me.txtInstitunalRate_Medsmart,System.ComponentModel.ISupportInitialize).BeginInit
+        CType(Me.txtInstitutionalRate_Medsmart,System.ComponentModel.ISupportInitialize).BeginInit
         Me.Gb_PROMPT.SuspendLayout
         Me.GB_Keimed.SuspendLayout
         Me.Gb_Medley.SuspendLayout
@@ -1079,7 +1079,7 @@ Partial Class frmExportData
         Me.Gb_MedsMart.Controls.Add(Me.txtTradeRate_MedsMart)
         Me.Gb_MedsMart.Controls.Add(Me.Label33)
         Me.Gb_MedsMart.Controls.Add(Me.txtDistRate_Medsmart)
-        Me.Gb_MedsMart.Controls.Add(Me.txtInstitunalRate_Medsmart)
+        Me.Gb_MedsMart.Controls.Add(Me.txtInstitutionalRate_Medsmart)
         Me.Gb_MedsMart.Controls.Add(Me.Label31)
         Me.Gb_MedsMart.Controls.Add(Me.txtUName_MedSmart)
         Me.Gb_MedsMart.Controls.Add(Me.Label27)
@@ -1091,7 +1091,7 @@ Partial Class frmExportData
         Me.Gb_MedsMart.Controls.Add(Me.Label29)
         Me.Gb_MedsMart.Controls.Add(Me.txtVendor_Medsmart)
         Me.Gb_MedsMart.Controls.Add(Me.Label30)
-        Me.Gb_MedsMart.Controls.Add(Me.txtDistributorRate_MedsMart)
+        Me.Gb_MedsMart.Controls.Add(Me.lblDistributorRate_MedsMart)
         Me.Gb_MedsMart.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0,Byte))
         Me.Gb_MedsMart.Location = New System.Drawing.Point(72, 2)
         Me.Gb_MedsMart.Name = "Gb_MedsMart"
@@ -1129,14 +1129,14 @@ Partial Class frmExportData
         Me.txtDistRate_Medsmart.Size = New System.Drawing.Size(44, 24)
         Me.txtDistRate_Medsmart.TabIndex = 6
         '
-        'txtInstitunalRate_Medsmart
+        'txtInstitutionalRate_Medsmart
         '
-        Me.txtInstitunalRate_Medsmart.Font = New System.Drawing.Font("Microsoft Sans Serif", 10.8!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0,Byte))
-        Me.txtInstitunalRate_Medsmart.Location = New System.Drawing.Point(261, 129)
-        Me.txtInstitunalRate_Medsmart.Margin = New System.Windows.Forms.Padding(2)
-        Me.txtInstitunalRate_Medsmart.Name = "txtInstitunalRate_Medsmart"
-        Me.txtInstitunalRate_Medsmart.Size = New System.Drawing.Size(44, 24)
-        Me.txtInstitunalRate_Medsmart.TabIndex = 5
+        Me.txtInstitutionalRate_Medsmart.Font = New System.Drawing.Font("Microsoft Sans Serif", 10.8!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0,Byte))
+        Me.txtInstitutionalRate_Medsmart.Location = New System.Drawing.Point(261, 129)
+        Me.txtInstitutionalRate_Medsmart.Margin = New System.Windows.Forms.Padding(2)
+        Me.txtInstitutionalRate_Medsmart.Name = "txtInstitutionalRate_Medsmart"
+        Me.txtInstitutionalRate_Medsmart.Size = New System.Drawing.Size(44, 24)
+        Me.txtInstitutionalRate_Medsmart.TabIndex = 5
         '
         'Label31
         '
@@ -1243,15 +1243,15 @@ Partial Class frmExportData
         Me.Label30.TabIndex = 0
         Me.Label30.Text = "Vendor Name :"
         '
-        'txtDistributorRate_MedsMart
+        'lblDistributorRate_MedsMart
         '
-        Me.txtDistributorRate_MedsMart.AutoSize = true
-        Me.txtDistributorRate_MedsMart.Font = New System.Drawing.Font("Microsoft Sans Serif", 12!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0,Byte))
-        Me.txtDistributorRate_MedsMart.Location = New System.Drawing.Point(31, 129)
-        Me.txtDistributorRate_MedsMart.Name = "txtDistributorRate_MedsMart"
-        Me.txtDistributorRate_MedsMart.Size = New System.Drawing.Size(103, 20)
-        Me.txtDistributorRate_MedsMart.TabIndex = 9
-        Me.txtDistributorRate_MedsMart.Text = "Distributor :"
+        Me.lblDistributorRate_MedsMart.AutoSize = true
+        Me.lblDistributorRate_MedsMart.Font = New System.Drawing.Font("Microsoft Sans Serif", 12!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0,Byte))
+        Me.lblDistributorRate_MedsMart.Location = New System.Drawing.Point(31, 129)
+        Me.lblDistributorRate_MedsMart.Name = "lblDistributorRate_MedsMart"
+        Me.lblDistributorRate_MedsMart.Size = New System.Drawing.Size(103, 20)
+        Me.lblDistributorRate_MedsMart.TabIndex = 9
+        Me.lblDistributorRate_MedsMart.Text = "Distributor :"
         '
         'Gb_PROMPT
         '
@@ -1560,7 +1560,7 @@ Partial Class frmExportData
         Me.Gb_MedsMart.PerformLayout
         CType(Me.txtTradeRate_MedsMart,System.ComponentModel.ISupportInitialize).EndInit
         CType(Me.txtDistRate_Medsmart,System.ComponentModel.ISupportInitialize).EndInit
-        CType(Me.txtInstitunalRate_Medsmart,System.ComponentModel.ISupportInitialize).EndInit
+        CType(Me.txtInstitutionalRate_Medsmart,System.ComponentModel.ISupportInitialize).EndInit
         Me.Gb_PROMPT.ResumeLayout(false)
         Me.Gb_PROMPT.PerformLayout
         Me.GB_Keimed.ResumeLayout(false)
@@ -1673,9 +1673,9 @@ End Sub
     Friend WithEvents txtTradeRate_MedsMart As System.Windows.Forms.NumericUpDown
     Friend WithEvents Label33 As System.Windows.Forms.Label
     Friend WithEvents txtDistRate_Medsmart As System.Windows.Forms.NumericUpDown
-    Friend WithEvents txtInstitunalRate_Medsmart As System.Windows.Forms.NumericUpDown
+    Friend WithEvents txtInstitutionalRate_Medsmart As System.Windows.Forms.NumericUpDown
     Friend WithEvents Label31 As System.Windows.Forms.Label
-    Friend WithEvents txtDistributorRate_MedsMart As Label
+    Friend WithEvents lblDistributorRate_MedsMart As Label
     Friend WithEvents Gb_PROMPT As GroupBox
     Friend WithEvents Txt_DeveloperKey As TextBox
     Friend WithEvents Label32 As Label

@@ -13,7 +13,7 @@ Partial Public Class frmExportData
         Dim mCust As String
         Dim mTotalRecords, mCurrentCount, mLoopCount As Integer
         Dim i As Integer
-        Dim Batsize As Long
+        Dim lLastCustomerCode As Long
         Dim lStrSql As String
         Dim mCBLOCKED As String
         Dim mCSTATUS As String
@@ -21,7 +21,7 @@ Partial Public Class frmExportData
         mTotalRecords = 0
         mLoopCount = 0
         i = 800
-        Batsize = 0
+        lLastCustomerCode = 0
         lStrSql = ""
         mCust = ""
         Dim tSlcd As String = "OG"
@@ -52,7 +52,7 @@ Partial Public Class frmExportData
                 ' statement.
                 mTotalRecords = gda.GetRecordsCount("Select count(*) from acm with(nolock) where code >0 and slcd = 'CL' and (SyncMark  NOT like '%O%' or SyncMark='' or SyncMark is null) ")
             Else
-                mTotalRecords = gda.GetRecordsCount("Select count(*) from acm where code > " & Batsize & " and slcd = 'CL' and (SyncMark  NOT like '%O%' or SyncMark ='' or SyncMark is null) ")
+                mTotalRecords = gda.GetRecordsCount("Select count(*) from acm where code > " & lLastCustomerCode & " and slcd = 'CL' and (SyncMark  NOT like '%O%' or SyncMark ='' or SyncMark is null) ")
             End If
             ' Assigning the Double quotient to an Integer rounds it, so the next line turns this
             ' into a ceiling. For example, 1000 records give 1.25, rounded to 1, then raised to 2
@@ -106,8 +106,8 @@ Partial Public Class frmExportData
                 BackgroundWorker1.ReportProgress(100 / mLoopCount * mCurrentCount)
 
                 ' Keyset paging: each batch starts after the highest ChemistCode already sent, in
-                ' numeric order. Batsize is moved to the last code of the batch below.
-                lStrSql = "select top " & i & " * from zzTmpOGCust where convert(int,ChemistCode) > " & Batsize & " order by convert(int,ChemistCode)"
+                ' numeric order. lLastCustomerCode is moved to the last code of the batch below.
+                lStrSql = "select top " & i & " * from zzTmpOGCust where convert(int,ChemistCode) > " & lLastCustomerCode & " order by convert(int,ChemistCode)"
 
                 dtCust = gda.ExecuteDataTable(lStrSql)
                 If dtCust.Rows.Count > 0 Then
@@ -116,7 +116,7 @@ Partial Public Class frmExportData
                     ' in this batch are marked.
                     Dim newListOfIds = dtCust.AsEnumerable().[Select](Function(k) CType(k("ChemistCode").ToString(), String)).ToList()
                     mCust = String.Join(",", newListOfIds.ToArray())
-                    Batsize = dtCust.Rows(dtCust.Rows.Count - 1)("ChemistCode").ToString()
+                    lLastCustomerCode = dtCust.Rows(dtCust.Rows.Count - 1)("ChemistCode").ToString()
 
                     ' The service expects the row array wrapped in an object under the key
                     ' ERPChemists.

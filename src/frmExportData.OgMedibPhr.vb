@@ -15,7 +15,7 @@ Partial Public Class frmExportData
         Dim offVal As Long
         Dim mSql As String
 
-        Dim CntsmAll As Boolean
+        Dim isInternetActive As Boolean
 
         rowCnt = 0
         cycles = 0
@@ -32,8 +32,8 @@ Partial Public Class frmExportData
         Try
             ' With no connection the method writes a log file and returns. Nothing is retried
             ' until the next call.
-            CntsmAll = CheckForInternetConnection()
-            If CntsmAll = False Then
+            isInternetActive = CheckForInternetConnection()
+            If isInternetActive = False Then
                 CreateTextFile("Errlog" & mModuleName & "_Mst1.txt", "No Internet Connectivity !!! Try later !", False)
                 Exit Sub
             End If
@@ -138,7 +138,7 @@ Partial Public Class frmExportData
         Dim mPendingOrdersDT As New DataTable
         Dim cycles, readrows, p As Integer
         Dim offVal As Long
-        Dim SalesString3, SalesString1, TmpJsonStr, mTableName As String
+        Dim SalesString3, TmpJsonStr, mTableName As String
         Dim SuccessFlg As Boolean
 
         Dim rowCnt As Integer = 0
@@ -148,7 +148,6 @@ Partial Public Class frmExportData
         SalesString3 = ""
         TmpJsonStr = ""
         mTableName = "zzTmpOGOutStanding"
-        SalesString1 = ""
         Dim mModuleName As String = "OG"
         SuccessFlg = True
         TimerAPI.Interval = mInterval
@@ -253,7 +252,7 @@ Partial Public Class frmExportData
         Dim BatchMsg As String
         Dim mCodes As String
         Dim mModuleName As String = "MEDIB"
-        Dim CntsmAll As Boolean
+        Dim isInternetActive As Boolean
         Dim mTableName As String = "zzTmp" & mModuleName & "Item"
         Dim StrPackColumn, stkWhere As String
         Dim mItemDT As New DataTable
@@ -273,8 +272,8 @@ Partial Public Class frmExportData
         TimerAPI.Interval = mInterval
 
         Try
-            CntsmAll = CheckForInternetConnection()
-            If CntsmAll = False Then
+            isInternetActive = CheckForInternetConnection()
+            If isInternetActive = False Then
                 CreateTextFile("ErrlogMEDIB_Item1.txt", "No Internet Connectivity !!! Try later !", False)
                 Exit Sub
             End If
@@ -285,10 +284,6 @@ Partial Public Class frmExportData
 
 
         Try
-            Dim lNolock As String
-            If gFromAccess = False Then
-                lNolock = " with (nolock) "
-            End If
             ' Every item with a positive code gets an ItemAPISync row, so the count below sees new
             ' items. A NULL QtyMEDIB there means the item has never been sent.
             gda.InsertUpdateDeleteRecord("insert into ItemAPISync (itemc) select code from item with (nolock) where code > 0  and code not in (select itemc from ItemAPISync)", 0)
@@ -398,7 +393,7 @@ Partial Public Class frmExportData
         Dim offVal As Long
         Dim mSql As String
 
-        Dim CnstoAll As Boolean
+        Dim isInternetActive As Boolean
         Dim mModuleName As String = "PHR"
         Dim mTableName As String = "zzTmp" & mModuleName & "Cust"
 
@@ -411,8 +406,8 @@ Partial Public Class frmExportData
         TimerAPI.Interval = mInterval
 
         Try
-            CnstoAll = CheckForInternetConnection()
-            If CnstoAll = False Then
+            isInternetActive = CheckForInternetConnection()
+            If isInternetActive = False Then
                 CreateTextFile("Errlog" & mModuleName & "_Cust1.txt", "No Internet Connectivity !!! Try later !", False)
                 Exit Sub
             End If

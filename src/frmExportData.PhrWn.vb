@@ -91,7 +91,7 @@ Partial Public Class frmExportData
     End Sub
     Private Sub SyncProduct_PHR(ByVal lUrl As String)
         Dim dt_Item As New DataTable, obj_JToken As Newtonsoft.Json.Linq.JToken
-        Dim sqlstr, ItemList As String, TotalLoop, RecordLimit, iBuff As Integer, MaxItemCode As Long, zname As String
+        Dim sqlstr, ItemList As String, TotalLoop, RecordLimit, iBuff As Integer, MaxItemCode As Long
         Dim TotalRecords As Integer = 0
         Dim prefix, where_2, packCol, Locked, CasePack As String
         TotalLoop = 0
@@ -118,9 +118,6 @@ Partial Public Class frmExportData
             Return
         End Try
         Try
-            If gFromAccess = False Then
-                zname = " with (nolock) "
-            End If
             ' Must run before the SELECT INTO below, which inner joins ItemAPISync. An item
             ' without a row there would not be sent.
             gda.InsertUpdateDeleteRecord("insert into ItemAPISync (itemc) select code from item with (nolock) where code > 0 and code not in (select itemc from ItemAPISync)", 0)
@@ -212,7 +209,7 @@ Partial Public Class frmExportData
     End Sub
     Private Sub SyncSchemes_PHR(ByVal lUrl As String)
         Dim dt_Scheme As New DataTable, obj_JToken As Newtonsoft.Json.Linq.JToken
-        Dim sqlstr, SchList As String, TotalLoop, RecordLimit, zBuff As Integer, MaxSchCode As Long, zname As String
+        Dim sqlstr, SchList As String, TotalLoop, RecordLimit, zBuff As Integer, MaxSchCode As Long, lNolock As String
         Dim TotalRecords As Integer = 0
         Dim where_1, where_2 As String
         TotalLoop = 0
@@ -237,13 +234,13 @@ Partial Public Class frmExportData
         End Try
         Try
             If gFromAccess = False Then
-                zname = " with(nolock) "
+                lNolock = " with(nolock) "
             End If
             If mTradename = "ELNOREL" Then
                 where_2 = " and i.code not in (select lockcode from custitemlock where slcd='CC' and LockType = 'IT')"
                 where_1 = " and i.compcode not in (select lockcode from custitemlock where slcd='CC' and LockType = 'CO') " & where_2
             End If
-            TotalRecords = gda.GetRecordsCount("Select count(*) from item i " & zname & "  where code > 0 and  sscm1<>0 " & where_1)
+            TotalRecords = gda.GetRecordsCount("Select count(*) from item i " & lNolock & "  where code > 0 and  sscm1<>0 " & where_1)
             TotalLoop = TotalRecords / RecordLimit
             If TotalLoop < (TotalRecords / RecordLimit) Then TotalLoop = TotalLoop + 1
             DropTable(ztable)
@@ -266,7 +263,7 @@ Partial Public Class frmExportData
                      " ,isnull(Add_sc,'Q') as [Key], " & _
                     " convert(int,case when i.Hscm='Y' and i.Sscm1>0 then (case when '" & Replace(mSaleScmByPer, "'", "''") & "' = 'Y' then case when " & _
                     "ie.HScmQty>0 then ie.HScmQty else ((i.Sscm1+i.Sscm2)/2)+.99 end else ((i.Sscm1)/2)+.99 end) else 0 end) as [HsQty] " & _
-                    " into " & ztable & "  from item i " & zname & " left join itemextra ie " & zname & " on (ie.itemc=i.code) " & _
+                    " into " & ztable & "  from item i " & lNolock & " left join itemextra ie " & lNolock & " on (ie.itemc=i.code) " & _
                     " where i.sscm1<>0 " & where_1 & " order by convert(int,i.code) ;"
                 End If
                 gda.InsertUpdateDeleteRecord(sqlstr, 0)
@@ -411,8 +408,8 @@ Partial Public Class frmExportData
             Else
                 obj_JToken_wn = Newtonsoft.Json.Linq.JObject.Parse(mStrResponse)
                 ' The reply must hold access_token; without it ToString throws and the Catch logs
-                ' the full exception. The token is kept in ltype.
-                ltype = obj_JToken_wn("access_token").ToString
+                ' the full exception. The token is kept in mWNAccessToken.
+                mWNAccessToken = obj_JToken_wn("access_token").ToString
             End If
         Catch ex As Exception
             CreateTextFile("Errlog_WN_Info3.txt", ex.ToString(), False)

@@ -31,7 +31,7 @@ Partial Public Class frmExportData
         Dim lstr As String
         Dim sqlstr As String = ""
         Dim urlQstr As String
-        Dim frgn As String = ""
+        Dim lNolock As String = ""
 
         rowCount = 0
         rowId = 0
@@ -57,17 +57,17 @@ Partial Public Class frmExportData
         Try
 
             If gFromAccess = False Then
-                frgn = "with (nolock)"
+                lNolock = "with (nolock)"
             End If
 
             ' Every qualifying bill is re-flagged on each run, so all of them are sent again every
             ' time. Customers whose name starts with '~' are left out.
             gda.InsertUpdateDeleteRecord("update Billost set OSAmtPROMPT = -999 where slcd = 'CL' " &
                                          " and vtype in ('SB','SR','CN','DN','BC','RQ') " &
-                                         " and Acno in (select code from Acm " & frgn & " where SUBSTRING(name,1,1) <> '~' and Slcd = 'CL' )")
+                                         " and Acno in (select code from Acm " & lNolock & " where SUBSTRING(name,1,1) <> '~' and Slcd = 'CL' )")
 
 
-            rowCount = gda.GetRecordsCount("Select count(*) from billost " & frgn & " where [slcd]='CL' and [OSAmtPROMPT]=convert(decimal(18,2),-999) ")
+            rowCount = gda.GetRecordsCount("Select count(*) from billost " & lNolock & " where [slcd]='CL' and [OSAmtPROMPT]=convert(decimal(18,2),-999) ")
 
             ' This is a ceiling division. For 4500 rows, 4500/2000 = 2.25, CInt gives 2, and 2 <
             ' 2.25 makes it 3 batches. When CInt rounds up, as with 7000/2000 = 3.5 giving 4, the
@@ -161,7 +161,7 @@ Partial Public Class frmExportData
         Dim lstr As String
         Dim sqlstr As String = ""
         Dim urlQstr As String
-        Dim frgn As String = ""
+        Dim lNolock As String = ""
 
         rowCount = 0
         rowId = 0
@@ -188,11 +188,11 @@ Partial Public Class frmExportData
         Try
 
             If gFromAccess = False Then
-                frgn = " with(nolock) "
+                lNolock = " with(nolock) "
             End If
 
 
-            rowCount = gda.GetRecordsCount("Select count(*) from fifo " & frgn & " where scm1<>0 ")
+            rowCount = gda.GetRecordsCount("Select count(*) from fifo " & lNolock & " where scm1<>0 ")
 
             rowId = CInt(rowCount / recCount)
             If rowId < rowCount / recCount Then
@@ -209,7 +209,7 @@ Partial Public Class frmExportData
             lstr = "select  convert(varchar,itemc) as [ProductCode],scm1 as [Quantity],scm2 as [FreeQuantity],0 as [MinQuantity] " &
                  " ,0 as [SchemePercentage],'' as [SchemeStartDate],'' as [SchemeExpiryDate] " &
                  " into zzTmpPROMPTSch " &
-                 " from fifo " & frgn & " where scm1 <> 0 order by Itemc ;"
+                 " from fifo " & lNolock & " where scm1 <> 0 order by Itemc ;"
 
             gda.InsertUpdateDeleteRecord(lstr)
 
@@ -417,7 +417,7 @@ Partial Public Class frmExportData
         Dim stritemid As String
         Dim lstr As String
         Dim sqlstr, cQueryItemExcept, packType, folderid_filter, ColorStr As String
-        Dim frgn As String
+        Dim lNolock As String
 
         sqlstr = ""
         rowCount = 0
@@ -431,7 +431,7 @@ Partial Public Class frmExportData
         folderid_filter = ""
         ColorStr = ""
         itemc = Nothing
-        frgn = ""
+        lNolock = ""
         TimerAPI.Interval = mInterval
 
         Try
@@ -448,7 +448,7 @@ Partial Public Class frmExportData
         Try
 
             If gFromAccess = False Then
-                frgn = " with (nolock) "
+                lNolock = " with (nolock) "
             End If
 
             ' cQueryItemExcept is still empty at this point; it is only assigned at 447.

@@ -245,7 +245,7 @@ Partial Public Class frmExportData
     End Function
 
     Function methodRequestGet(lurl As String, Optional reqString As String = "",
-                              Optional Utype As String = "", Optional requsetData As String = "GET") As String
+                              Optional Utype As String = "", Optional lReqMethod As String = "GET") As String
         mStatusCode = 0
         Dim encoding As ASCIIEncoding = New ASCIIEncoding()
         Try
@@ -253,7 +253,7 @@ Partial Public Class frmExportData
             Dim postReqData As Byte() = encoding.GetBytes(reqString)
             Dim postreq As HttpWebRequest = CType(WebRequest.Create(lurl), HttpWebRequest)
 
-            postreq.Method = requsetData
+            postreq.Method = lReqMethod
             postreq.ContentType = "application/json"
             If Utype.ToUpper = "RETAILIO" Or Utype.ToUpper = "OG" Then
                 postreq.Headers.Add("source", "api-client")

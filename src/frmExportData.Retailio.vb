@@ -22,7 +22,7 @@ Partial Public Class frmExportData
         lPageNo = 0
         lSql = ""
         Dim mItemList As String
-        Dim lWaitText As String = ""
+        Dim lNolock As String = ""
         mNoNarration = ""
         mItemList = ""
         lPicOrPack = ""
@@ -46,7 +46,7 @@ Partial Public Class frmExportData
 
         Try
             ' Table hints apply only to SQL Server. Under Access the text stays empty.
-            If gFromAccess = False Then lWaitText = " with (nolock) "
+            If gFromAccess = False Then lNolock = " with (nolock) "
             ' Wraps the admin database name in brackets and doubles any "]" so it stays a single
             ' identifier. For example, ab]c becomes [ab]]c].dbo.
             If mAdminDbName <> "" Then lAdminDb = String.Format("[{0}].dbo.", Replace(mAdminDbName, "]", "]]"))
@@ -61,7 +61,7 @@ Partial Public Class frmExportData
 
             ' Registers every item code not yet in ItemAPISync. New rows have a null QtyRetailio,
             ' so the count and select below treat them as changed.
-            lSql = String.Format("insert into ItemAPISync (itemc) select i.code from {0}item i " & lWaitText & " where i.code > 0 and i.code not in (select itemc from ItemAPISync)", lAdminDb)
+            lSql = String.Format("insert into ItemAPISync (itemc) select i.code from {0}item i " & lNolock & " where i.code > 0 and i.code not in (select itemc from ItemAPISync)", lAdminDb)
             gda.InsertUpdateDeleteRecord(lSql)
 
             ' Counts the items still to send: stock differs from the last accepted quantity, or
@@ -190,7 +190,7 @@ Partial Public Class frmExportData
         mTableName = ""
         lCondition = ""
         Dim mCaption As String
-        Dim lWaitText As String = ""
+        Dim lNolock As String = ""
         mCaption = "RETAILIO"
         TimerAPI.Interval = mInterval
 
@@ -204,10 +204,10 @@ Partial Public Class frmExportData
             Exit Sub
         End Try
         Try
-            If gFromAccess = False Then lWaitText = "with (nolock)"
+            If gFromAccess = False Then lNolock = "with (nolock)"
             ' The inner join on PorderCount limits the list to invoices whose sales order has this
             ' service's order type.
-            mQty = gda.GetRecordsCount("Select count(*) from billost b " & lWaitText & " left join Salepurchase1 s1 with (nolock) on ( S1.vtyp = b.Vtype and S1.Vno = b.vno) " _
+            mQty = gda.GetRecordsCount("Select count(*) from billost b " & lNolock & " left join Salepurchase1 s1 with (nolock) on ( S1.vtyp = b.Vtype and S1.Vno = b.vno) " _
                 & " inner join PorderCount po with(nolock) on (convert(nvarchar,po.ordno)=s1.OrdNo and po.OrdType='" & mCaption & "') where b.Osamt <> 0 and b.slcd='CL' ")
             lTotalPages = mQty / mPageSize
             If lTotalPages < mQty / mPageSize Then lTotalPages = lTotalPages + 1
@@ -266,8 +266,8 @@ Partial Public Class frmExportData
     ''' Sends per-customer outstanding totals with bill and credit-note detail. Posts happen every 3
     ''' customers and once more at the last customer.
     ''' </summary>
-    Private Sub SyncOutSatnding_RETAILIO(lUrlOutStanding As String)
-        Dim lSql, mWaitText As String
+    Private Sub SyncOutStanding_RETAILIO(lUrlOutStanding As String)
+        Dim lSql, lNolock As String
         Dim recs As OleDbDataReader
         Dim prev, main As Boolean
         Dim mCustList As String
@@ -305,12 +305,12 @@ Partial Public Class frmExportData
         End Try
 
         Try
-            If gFromAccess = False Then mWaitText = "with (nolock)"
+            If gFromAccess = False Then lNolock = "with (nolock)"
             ' Flags with -999 every bill whose amount changed since its last accepted send, or
             ' that was never sent. Customers whose name starts with "~" are skipped.
             gda.InsertUpdateDeleteRecord("update Billost set OSAmtRETAILIO = -999 where slcd = 'CL' " _
                     & " and vtype in ('SB','SR','CN','DN','BC','BE') and (osAmt <> OSAmtRETAILIO or OSAmtRETAILIO is null) " _
-                    & " and Acno in (select code from Acm " & mWaitText & " where SUBSTRING(name,1,1) <> '~' and Slcd = 'CL' )")
+                    & " and Acno in (select code from Acm " & lNolock & " where SUBSTRING(name,1,1) <> '~' and Slcd = 'CL' )")
 
             DropTable("zzTmpRetailioDue")
             If gFromAccess = False Then
@@ -322,7 +322,7 @@ Partial Public Class frmExportData
             End If
             gda.InsertUpdateDeleteRecord(lSql)
             ' The row count of the grouped result is the number of customers.
-            mQty = gda.ExecuteDataTable("Select count(customerCode) from zzTmpRetailioDue " & mWaitText & "  " _
+            mQty = gda.ExecuteDataTable("Select count(customerCode) from zzTmpRetailioDue " & lNolock & "  " _
                 & " group by customerCode order by CONVERT(int,customerCode) ").Rows.Count
 
             If mQty = 0 Then

@@ -275,7 +275,7 @@ Partial Public Class frmExportData
 
                 ' Argument order sets the column mapping. Dist rate goes to BalQtyType,
                 ' institutional rate to MinOrderAmt and trade rate to LeastLevel.
-                sqlstr = String.Format(Globalization.CultureInfo.InvariantCulture, sqlstr, txtVendor_Medsmart.Text.Trim.Replace("'", "''"), txtStoreId_MedsMart.Text.Trim.Replace("'", "''"), txtUrl_MedsMart.Text.Trim.Replace("'", "''"), txtUName_MedSmart.Text.Trim.Replace("'", "''"), txtPass_MedsMart.Text.Trim.Replace("'", "''"), txtDistRate_Medsmart.Value, txtInstitunalRate_Medsmart.Value, txtTradeRate_MedsMart.Value)
+                sqlstr = String.Format(Globalization.CultureInfo.InvariantCulture, sqlstr, txtVendor_Medsmart.Text.Trim.Replace("'", "''"), txtStoreId_MedsMart.Text.Trim.Replace("'", "''"), txtUrl_MedsMart.Text.Trim.Replace("'", "''"), txtUName_MedSmart.Text.Trim.Replace("'", "''"), txtPass_MedsMart.Text.Trim.Replace("'", "''"), txtDistRate_Medsmart.Value, txtInstitutionalRate_Medsmart.Value, txtTradeRate_MedsMart.Value)
 
 
             ElseIf Gb_PROMPT.Visible = True Then

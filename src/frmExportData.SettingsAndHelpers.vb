@@ -187,7 +187,7 @@ Partial Public Class frmExportData
     ''' </summary>
     Private Sub CheckTpSettings()
         Dim DR As OleDbDataReader
-        Dim falg As Boolean = False
+        Dim lCanSync As Boolean = False
         Dim IsCloudSaleUnit As Boolean = False
         Gb_SettingCtrl.Visible = False
         Gb_AIOCD.Visible = False
@@ -206,7 +206,7 @@ Partial Public Class frmExportData
 
         ' UPDSCM alone means scheme update only, so no partner settings are checked.
         If gUserType.ToString.ToUpper = "UPDSCM" Then
-            falg = True
+            lCanSync = True
         Else
             For Each tp As String In gUserType.Split(",")
                 Try
@@ -230,7 +230,7 @@ Partial Public Class frmExportData
                     If DR.HasRows = False Then
                         DR.Close()
                         BackgroundWorker1.CancelAsync()
-                        falg = False
+                        lCanSync = False
                         ' A non-empty central sale unit shows the less-percent panels. Only the
                         ' Retailio and WN settings have them.
                         If mCentralSaleUnit <> "" Then
@@ -269,11 +269,11 @@ Partial Public Class frmExportData
                         Me.BringToFront()
                         Exit For
                     End If
-                    ' falg ends up reflecting the last partner processed. An exception leaves it
+                    ' lCanSync ends up reflecting the last partner processed. An exception leaves it
                     ' at its previous value, so an error on the first partner keeps sync from
                     ' starting.
                     DR.Close()
-                    falg = True
+                    lCanSync = True
 
                 Catch ex As Exception
                     CreateTextFile("Errlog_" + tp.ToString + ".txt", ex.Message)
@@ -282,7 +282,7 @@ Partial Public Class frmExportData
         End If
 
 
-        If falg Then
+        If lCanSync Then
             Switch(True, "")
             ShowNotify("Connection Established for Synchronization ! ")
             ' The sync timer fires every 5000 ms, which is 5 seconds.

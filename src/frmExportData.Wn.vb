@@ -42,8 +42,8 @@ Partial Public Class frmExportData
         mFilter = ""
         fromDB = ""
         itemList = Nothing
-        ' The posting path is the user ID, with ltype passed as access_token.
-        lHttpPostUrl = String.Format("{0}?access_token={1}", mUserID, ltype)
+        ' The posting path is the user ID, with mWNAccessToken passed as access_token.
+        lHttpPostUrl = String.Format("{0}?access_token={1}", mUserID, mWNAccessToken)
 
         ' Same dd-MMM-yy text as stored in Dt1 and written back at 192.
         TDstr = Now.ToString("dd-MMM-yy")
@@ -248,7 +248,7 @@ Partial Public Class frmExportData
         qry = ""
         centralSaleUnitStr = ""
         Dim idStr As String = ""
-        lHttpPostUrl = String.Format("{0}?access_token={1}", mUserID, ltype)
+        lHttpPostUrl = String.Format("{0}?access_token={1}", mUserID, mWNAccessToken)
 
         TimerAPI.Interval = mInterval
         Try
@@ -390,7 +390,7 @@ Partial Public Class frmExportData
         Dim sync As String = "WN"
         Dim smTable As String = "zzTmp" & sync & "Sman"
         centralSaleUnitStr = ""
-        lHttpPostUrl = String.Format("{0}?access_token={1}", mUserID, ltype)
+        lHttpPostUrl = String.Format("{0}?access_token={1}", mUserID, mWNAccessToken)
 
         TimerAPI.Interval = mInterval
 

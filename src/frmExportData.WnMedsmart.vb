@@ -7,7 +7,7 @@ Partial Public Class frmExportData
     Private Sub SyncOutStanding_WN(ByVal lUrl As String)
         Dim tr As OleDbTransaction
         Dim mDT As New DataTable
-        Dim optionString As String
+        Dim lNolock As String
         Dim intLastRecCount As Integer
         Dim mRowsCount As Integer
         Dim mLastAcNo As Long
@@ -19,10 +19,10 @@ Partial Public Class frmExportData
         mLastAcNo = 0
         mStrCustCode = ""
         Dim mCustIds As String = ""
-        optionString = ""
+        lNolock = ""
 
         'Build URL parameters with access token
-        Dim urlParameters As String = String.Format("{0}?access_token={1}", mUserID, ltype)
+        Dim urlParameters As String = String.Format("{0}?access_token={1}", mUserID, mWNAccessToken)
 
         'Default date format for WN 
         mDateFormat = "yyyy-mm-dd"
@@ -49,7 +49,7 @@ Partial Public Class frmExportData
 
         Try
             If gFromAccess = False Then
-                optionString = "with (nolock)"
+                lNolock = "with (nolock)"
             End If
 
             ' The transaction below needs an open connection.
@@ -72,7 +72,7 @@ Partial Public Class frmExportData
             End Try
 
             'Get transaction count
-            mRowsCount = gda.GetRecordsCount("Select count(*) from billost " & optionString & " where [slcd]='" & "CL" & "' and [OSAmtWN]=convert(decimal(18,2),-999) ")
+            mRowsCount = gda.GetRecordsCount("Select count(*) from billost " & lNolock & " where [slcd]='" & "CL" & "' and [OSAmtWN]=convert(decimal(18,2),-999) ")
             'Get number of iterations
             numberOfLoops = mRowsCount / intLastRecCount
             ' VB's / returns a Double, and assigning it to an Integer rounds to even, so this
@@ -184,7 +184,6 @@ Partial Public Class frmExportData
         Dim strFilePathPrice As String = ""
         mCustIds = ""
 
-        Dim mOptionalqry As String
         Dim mOptionalItemcode As String = ""
         Dim mUploadStatus As Boolean = False
 
@@ -224,9 +223,6 @@ Partial Public Class frmExportData
             End If
 
 
-            If gFromAccess = False Then
-                mOptionalqry = " with (nolock) "
-            End If
 
             ' New qualifying items are registered in ItemAPISync before counting. The count's
             ' conditions must match the select into the temp table, or the number of pages and the

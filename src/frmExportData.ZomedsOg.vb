@@ -171,7 +171,7 @@ Partial Public Class frmExportData
         Dim ItemLastId As Long
         Dim sqlStr As String
         Dim Items As String
-        Dim itmAlias As String = ""
+        Dim lNolock As String = ""
 
         Dim packsize As String
 
@@ -213,7 +213,7 @@ Partial Public Class frmExportData
                 ' so it is safe on every sync.
                 gda.InsertUpdateDeleteRecord("IF NOT EXISTS (SELECT 1  FROM SYS.COLUMNS WHERE OBJECT_ID = OBJECT_ID(N'[dbo].[ItemAPISync]') AND name = 'QtyZOMEDS') " &
                                             "BEGIN ALTER TABLE [dbo].[ItemAPISync] ADD QtyZOMEDS decimal(18,2) END ", 0)
-                itmAlias = " with (nolock) "
+                lNolock = " with (nolock) "
                 ' New items are seeded into ItemAPISync so the inner joins below can see them.
                 ' Their QtyZOMEDS starts out null, which marks them as never sent.
                 gda.InsertUpdateDeleteRecord("insert into ItemAPISync (itemc) select code from item with (nolock) " &
@@ -221,11 +221,11 @@ Partial Public Class frmExportData
                 ' This counts items whose closing quantity differs from the last quantity sent, or
                 ' that were never sent. It does not apply the clqty>=0 filter used for the work
                 ' table, so later batches may come back empty.
-                rc = gda.GetRecordsCount("Select count(*) from item i " & itmAlias & " inner join ItemAPISync it on i.code = it.itemc " &
+                rc = gda.GetRecordsCount("Select count(*) from item i " & lNolock & " inner join ItemAPISync it on i.code = it.itemc " &
                                          "where i.code > 0 and (i.clqty <> it.QtyZOMEDS or it.QtyZOMEDS is null )")
 
             Else
-                rc = gda.GetRecordsCount("Select count(*) from item " & itmAlias & " where code > 0 ")
+                rc = gda.GetRecordsCount("Select count(*) from item " & lNolock & " where code > 0 ")
 
             End If
 
@@ -325,7 +325,7 @@ Partial Public Class frmExportData
     End Sub
 
     Private Sub SyncDuelistZomeds(lUrlOutStanding As String)
-        Dim x As String
+        Dim lNolock As String
         Dim rc, i, l_Qty As Integer
         Dim dtoustd As New DataTable
         Dim strqry As String
@@ -361,13 +361,13 @@ Partial Public Class frmExportData
 
         Try
             If gFromAccess = False Then
-                x = "with (nolock)"
+                lNolock = "with (nolock)"
             End If
 
 
             ' The count takes nonzero balances, while the work table keeps balances >= 0, so the
             ' batch count and the rows sent can differ.
-            rc = gda.GetRecordsCount("Select count(*) from billost " & x & " where Osamt <> 0 and slcd='CL' ")
+            rc = gda.GetRecordsCount("Select count(*) from billost " & lNolock & " where Osamt <> 0 and slcd='CL' ")
             i = rc / l_Qty
 
             If i < (rc / l_Qty) Then

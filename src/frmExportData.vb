@@ -65,7 +65,7 @@ Partial Public Class frmExportData
     ''' </summary>
     Public MedSmartDir As String = Application.StartupPath & "\ErrLog\MedSmartJson\"
 
-    Dim ltype As String = ""
+    Dim mWNAccessToken As String = ""
     Dim mUrlAiocd As String
     Dim mUrlZomedsItem As String
     Dim mUrlZomedsCust As String
