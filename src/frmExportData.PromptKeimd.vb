@@ -111,7 +111,7 @@ Partial Public Class frmExportData
 
                     mJsonStr = JsonConvert.SerializeObject(dt)
                     itemc = dt.AsEnumerable().Select(Function(r) r.Field(Of String)("CustomerCode")).ToList
-                    ' The comma-joined codes become the IN list of the update at 126.
+                    ' The comma-joined codes become the IN list of the update below.
                     sqlstr = String.Join(",", (From n In itemc Select n).ToArray)
 
                     lastJobId = CLng(dt.Rows(dt.Rows.Count - 1)("CustomerCode").ToString)
@@ -204,7 +204,7 @@ Partial Public Class frmExportData
                 Exit Sub
             End If
 
-            ' This ORDER BY does not fix the order of the copied table. The batch query at 206
+            ' This ORDER BY does not fix the order of the copied table. The batch query below
             ' does its own ordering.
             lstr = "select  convert(varchar,itemc) as [ProductCode],scm1 as [Quantity],scm2 as [FreeQuantity],0 as [MinQuantity] " &
                  " ,0 as [SchemePercentage],'' as [SchemeStartDate],'' as [SchemeExpiryDate] " &
@@ -301,7 +301,7 @@ Partial Public Class frmExportData
 
         Try
 
-            ' In the Access path rowCount stays 0, so the method returns at 302 without sending
+            ' In the Access path rowCount stays 0, so the method returns below without sending
             ' anything.
             If gFromAccess = False Then
                 ' Only bills whose last sent amount differs from Osamt, or was never sent, are
@@ -312,7 +312,7 @@ Partial Public Class frmExportData
                                          " where SUBSTRING(name,1,1) <> '~' and Slcd = 'CL' )" &
                                          " and (OsAmtKEIMD <> Osamt or OsAmtKEIMD is null)")
 
-                ' The count uses the same joins as the copy at 309, so it only counts bills that
+                ' The count uses the same joins as the copy below, so it only counts bills that
                 ' have a matching PorderCount row.
                 rowCount = gda.GetRecordsCount("Select count(*) from billost b with(nolock) inner join PorderCount po " &
                                            " with(nolock) on  (po.PurVno=b.Vno and po.PurVdt=b.Vdt and po.PurVtype=b.Vtype) " &
@@ -361,7 +361,7 @@ Partial Public Class frmExportData
 
                     mJsonStr = JsonConvert.SerializeObject(dt)
                     ' Field(Of Integer) needs Custid to come back as Int32. Any other column type
-                    ' throws and ends up in the catch at 364.
+                    ' throws and ends up in the catch below.
                     itemc = dt.AsEnumerable().Select(Function(r) r.Field(Of Integer)("Custid")).ToList
                     sqlstr = String.Join(",", (From n In itemc Select s = n.ToString).ToArray)
 
@@ -451,7 +451,7 @@ Partial Public Class frmExportData
                 lNolock = " with (nolock) "
             End If
 
-            ' cQueryItemExcept is still empty at this point; it is only assigned at 447.
+            ' cQueryItemExcept is still empty at this point; it is only assigned below.
             If mTradename.ToUpper = "ELNOREL" Then
                 folderid_filter = " and i.Compcode not in (select LockCode from CustItemLock where slcd='CC' and LockType = 'CO' ) " & cQueryItemExcept
                 ' Scheme text for ELNOREL. With Add_sc 'Q' or null it reads Sscm1+Sscm2, for
@@ -474,7 +474,7 @@ Partial Public Class frmExportData
             gda.InsertUpdateDeleteRecord("insert into ItemAPISync (itemc) select i.code from item i with (nolock) where i.code > 0 " & _
                                              "and i.code not in (select itemc from ItemAPISync) " & folderid_filter)
 
-            ' The count does not use the Company and CompanyGroup joins of the copy at 456, so it
+            ' The count does not use the Company and CompanyGroup joins of the copy below, so it
             ' can exceed the copied rows. Batches left over at the end read no rows and send
             ' nothing.
             rowCount = gda.GetRecordsCount("Select count(*) from item i with (nolock)  inner join ItemAPISync it on i.code = it.itemc where i.code>0 " & _
@@ -554,7 +554,7 @@ Partial Public Class frmExportData
                     lastJobId = CLng(dt.Rows(dt.Rows.Count - 1)("itemid").ToString)
 
                     ' Field(Of Integer) needs itemid to be Int32. These ids become the IN list of
-                    ' the update at 515.
+                    ' the update below.
                     itemc = dt.AsEnumerable().Select(Function(r) r.Field(Of Integer)("itemid")).ToList
 
                     mStrResponse = PostRequest(lUrl, mJsonStr, platform)

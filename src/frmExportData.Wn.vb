@@ -45,7 +45,7 @@ Partial Public Class frmExportData
         ' The posting path is the user ID, with mWNAccessToken passed as access_token.
         lHttpPostUrl = String.Format("{0}?access_token={1}", mUserID, mWNAccessToken)
 
-        ' Same dd-MMM-yy text as stored in Dt1 and written back at 192.
+        ' Same dd-MMM-yy text as stored in Dt1 and written back below.
         TDstr = Now.ToString("dd-MMM-yy")
         TimerAPI.Interval = mInterval
 
@@ -65,7 +65,7 @@ Partial Public Class frmExportData
         dr = gda.GetRecords(mStrsql)
         If dr.HasRows Then
             dr.Read()
-            ' Formatting to dd-MMM-yy drops the time of day, so the check at 98 compares whole
+            ' Formatting to dd-MMM-yy drops the time of day, so the check below compares whole
             ' days only.
             tDt = Format(dr.Item("Dt1"), "dd-MMM-yy")
         Else
@@ -117,7 +117,7 @@ Partial Public Class frmExportData
             End If
             If gFromAccess = False Then
                 ' The rows to send are copied into the work table once, so paging reads a fixed
-                ' set. {0} is filled with fromDB at 135.
+                ' set. {0} is filled with fromDB below.
                 qry = " select '" & Replace(mUserID, "'", "''") & "' as [distributorId]," & _
                       "CONVERT(varchar,i.code) as [pcode], " & _
                       " c.name as [manufName]," & _
@@ -171,7 +171,7 @@ Partial Public Class frmExportData
 
                     itemList = (From p In dt
                                 Select CStr(p!pcode)).ToList()
-                    ' The comma list of this page's numeric codes feeds the IN clause at 181.
+                    ' The comma list of this page's numeric codes feeds the IN clause below.
                     idStr = String.Join(",", itemList.ToArray())
 
                     mStrResponse = PostRequest(lUrl & lHttpPostUrl, mJsonStr, "WN")
@@ -200,7 +200,7 @@ Partial Public Class frmExportData
                     End If
 
                     ' The raw clqty is stored, not the reduced quantity sent, because the change
-                    ' test at 104 compares against clqty.
+                    ' test above compares against clqty.
                     gda.InsertUpdateDeleteRecord(String.Format("update It set It.QtyWN = i.clqty from ItemAPISync It inner join {0}item i on It.itemc = i.code " &
                             " where It.itemc in (" & idStr & ")", fromDB))
                     mJsonStr = ""
