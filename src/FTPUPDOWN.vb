@@ -185,7 +185,6 @@ Module FTPUPDOWN
         ' not stop the upload.
         deletefile(targetPath, filename, EnableSsl)
 
-        targetFTP = CType(WebRequest.Create(targetPath), FtpWebRequest)
         targetFTP = CType(WebRequest.Create(targetPath + "/" + filename), FtpWebRequest)
         targetFTP.Credentials = New NetworkCredential(FTPUsername, FTPPassword)
         targetFTP.Method = WebRequestMethods.Ftp.UploadFile
@@ -285,14 +284,12 @@ Module FTPUPDOWN
         ElseIf Not Directory.Exists(Path.GetDirectoryName(lFileName)) And Not Path.GetDirectoryName(lFileName).Trim = "" Then
             Directory.CreateDirectory(Path.GetDirectoryName(lFileName))
         End If
-        If Path.GetDirectoryName(lFileName).ToLower <> errPath.ToString.ToLower And Not Path.GetDirectoryName(lFileName).ToLower.Trim = "" Then
+        If Path.GetDirectoryName(lFileName).ToLower <> errPath.ToLower And Not Path.GetDirectoryName(lFileName).ToLower.Trim = "" Then
             Call File.WriteAllText(lFileName, lErrMessage)
         Else
             Call File.WriteAllText(errPath + lFileName, lErrMessage)
         End If
     End Sub
 
-#End Region
-#Region "File To Folder"
 #End Region
 End Module

@@ -6,11 +6,10 @@ Partial Public Class frmExportData
         Public Function ToReturnDic(r As DataRow) As Dictionary(Of String, Object)
             ' Maps each column name to this row's value; null fields come through as DBNull.Value,
             ' not Nothing.
-            Dim d = r.Table.Columns.Cast(Of DataColumn).Select(Function(c) New KeyValuePair(Of String, Object)(c.ColumnName, r(c.Ordinal))).ToDictionary(Function(k) k.Key, Function(v) v.Value)
-            Return d
+            Return r.Table.Columns.Cast(Of DataColumn).Select(Function(c) New KeyValuePair(Of String, Object)(c.ColumnName, r(c.Ordinal))).ToDictionary(Function(k) k.Key, Function(v) v.Value)
         End Function
     End Class
 
-    Private Delegate Sub SwitchDelegate(bool As Boolean, lMessage As String)
+    Private Delegate Sub SwitchDelegate(lConnected As Boolean, lMessage As String)
 #End Region
 End Class

@@ -263,7 +263,7 @@ Partial Public Class frmExportData
 #End Region
 
 
-#Region "Medley New"
+#Region "MEDLEY"
 
     ''' <summary>
     ''' Sends customers from every branch that are not yet marked 'Y', in batches of 10000 wrapped
@@ -360,7 +360,7 @@ Partial Public Class frmExportData
                          ).ToList
 
                     mResIdstr = String.Join(",", mResCodes.ToArray())
-                    mCode = CStr(dt.Rows(dt.Rows.Count - 1).Item("Code").ToString)
+                    mCode = dt.Rows(dt.Rows.Count - 1).Item("Code").ToString
 
                     mStrResponse = PostRequest(lUrlCustomer, mJsonStr, "MEDLEY")
 
@@ -486,7 +486,7 @@ Partial Public Class frmExportData
                     mJsonStr = JsonConvert.SerializeObject(dt)
                     ' Same envelope as for customers, with the rows under "Product".
                     mJsonStr = "{""MedleyId"" :""" & mToken & """,""Product"": [ " & mJsonStr.Substring(1, mJsonStr.Length - 2) & " ]}"
-                    mCode = CStr(dt.Rows(dt.Rows.Count - 1).Item("Code").ToString)
+                    mCode = dt.Rows(dt.Rows.Count - 1).Item("Code").ToString
 
                     mResIds = (From dr1 As DataRow In dt.AsEnumerable
                               Select Id = dr1.Item(0).ToString

@@ -114,7 +114,7 @@ Partial Public Class frmExportData
                     mJsonStr = JsonConvert.SerializeObject(dtCust)
                     ' These codes feed the IN list of the SyncMark update, so only the customers
                     ' in this batch are marked.
-                    Dim newListOfIds = dtCust.AsEnumerable().[Select](Function(k) CType(k("ChemistCode").ToString(), String)).ToList()
+                    Dim newListOfIds = dtCust.AsEnumerable().[Select](Function(k) k("ChemistCode").ToString()).ToList()
                     mCust = String.Join(",", newListOfIds.ToArray())
                     lLastCustomerCode = dtCust.Rows(dtCust.Rows.Count - 1)("ChemistCode").ToString()
 
@@ -391,7 +391,7 @@ Final:
                     mJsonStr = "{ ""Stockist_Stock_Temp"":" & JsonConvert.SerializeObject(dt_Product) & "}"
                     lStrProdCode = dt_Product.Rows(dt_Product.Rows.Count - 1)("Product_Code").ToString()
 
-                    Dim newListOfIds = dt_Product.AsEnumerable().[Select](Function(k) CType(k("Product_Code").ToString(), String)).ToList()
+                    Dim newListOfIds = dt_Product.AsEnumerable().[Select](Function(k) k("Product_Code").ToString()).ToList()
                     mStkProdCode = String.Join(",", newListOfIds.ToArray())
 
 Final:

@@ -6,22 +6,22 @@ Imports System.Text
 Partial Public Class frmExportData
     Inherits System.Windows.Forms.Form
 
-    Protected Sub Switch(ByVal bool As Boolean, Optional ByVal lMessage As String = "")
+    Protected Sub Switch(ByVal lConnected As Boolean, Optional ByVal lMessage As String = "")
         If lblGreen.InvokeRequired Then
-            lblGreen.Invoke(New SwitchDelegate(AddressOf Switch), bool, lMessage)
+            lblGreen.Invoke(New SwitchDelegate(AddressOf Switch), lConnected, lMessage)
             Return
         End If
         If lblRed.InvokeRequired Then
-            lblRed.Invoke(New SwitchDelegate(AddressOf Switch), bool, lMessage)
+            lblRed.Invoke(New SwitchDelegate(AddressOf Switch), lConnected, lMessage)
             Return
         End If
         If Label2.InvokeRequired Then
-            Label2.Invoke(New SwitchDelegate(AddressOf Switch), bool, lMessage)
+            Label2.Invoke(New SwitchDelegate(AddressOf Switch), lConnected, lMessage)
             Return
         End If
         ' False shows the red indicator with the caller's message. True always shows "Connected"
         ' and ignores lMessage.
-        If bool = False Then
+        If lConnected = False Then
             lblRed.Visible = True
             lblGreen.Visible = False
             Label2.Text = lMessage
@@ -40,7 +40,7 @@ Partial Public Class frmExportData
         ' would be missing.
         Using compressionStream = New DeflateStream(target, CompressionMode.Compress, True)
             Dim n As Integer = 1
-            Dim buffer As Byte() = New Byte(16384) {}
+            Dim buffer As Byte() = New Byte(BufferSize) {}
 
             While n > 0
                 n = inputStream.Read(buffer, 0, BufferSize)
@@ -58,7 +58,7 @@ Partial Public Class frmExportData
 
         Using compressionStream = New DeflateStream(inputStream, CompressionMode.Decompress, True)
             Dim n As Integer = 1
-            Dim buffer As Byte() = New Byte(16384) {}
+            Dim buffer As Byte() = New Byte(BufferSize) {}
 
             While n > 0
                 n = compressionStream.Read(buffer, 0, BufferSize)

@@ -1,7 +1,7 @@
 Partial Public Class frmExportData
     Inherits System.Windows.Forms.Form
 
-#Region "Save Settings starts from here"
+#Region "Save Settings"
 
     ''' <summary>
     ''' Saves one platform's settings. The platform is picked by the first visible group box, in the
@@ -72,7 +72,7 @@ Partial Public Class frmExportData
 
                 ' StockLessPer is numeric, so the decimal is appended without quotes, written with
                 ' a dot in any culture. A value of 2.5 closes the statement as ...,2.5).
-                sqlstr &= "" & txtLessPer_Retailio.Value.ToString(Globalization.CultureInfo.InvariantCulture) & ")"
+                sqlstr &= txtLessPer_Retailio.Value.ToString(Globalization.CultureInfo.InvariantCulture) & ")"
 
 
             ElseIf Gb_ZOMEDS.Visible = True Then
@@ -238,7 +238,7 @@ Partial Public Class frmExportData
                         "'" & txt_WanNoteUsername.Text.Trim.Replace("'", "''") & "','" & txt_WanNotePassword.Text.Trim.Replace("'", "''") & "','N','" & txtDBName_Wn.Text.Trim.Replace("'", "''") & "',"
 
                 ' Appended unquoted as a number, as in the Retailio branch.
-                sqlstr &= "" & txtLessPer_Wn.Value.ToString(Globalization.CultureInfo.InvariantCulture) & ")"
+                sqlstr &= txtLessPer_Wn.Value.ToString(Globalization.CultureInfo.InvariantCulture) & ")"
 
             ElseIf Gb_MedsMart.Visible = True Then
 

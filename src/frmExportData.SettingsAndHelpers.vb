@@ -205,15 +205,15 @@ Partial Public Class frmExportData
 
 
         ' UPDSCM alone means scheme update only, so no partner settings are checked.
-        If gUserType.ToString.ToUpper = "UPDSCM" Then
+        If gUserType.ToUpper = "UPDSCM" Then
             lCanSync = True
         Else
             For Each tp As String In gUserType.Split(",")
                 Try
-                    If tp.ToString.ToUpper = "FTP" Then
+                    If tp.ToUpper = "FTP" Then
                         Continue For
                     End If
-                    If tp.ToString.ToUpper = "ZOMEDS" Then
+                    If tp.ToUpper = "ZOMEDS" Then
                         ' ZOMEDS keeps its settings under three separate TPName rows, so a plain
                         ' match on the token would not find them.
                         DR = gda.ExecuteDataReader("select * from tpsettings where TPName in ('ZOMEDSInventory','ZOMEDSCustomer','ZOMEDSDuelist') ")
@@ -236,30 +236,30 @@ Partial Public Class frmExportData
                         If mCentralSaleUnit <> "" Then
                             IsCloudSaleUnit = True
                         End If
-                        If tp.ToString.ToUpper = "AIOCD" Then
+                        If tp.ToUpper = "AIOCD" Then
                             AIOCDSettings()
-                        ElseIf tp.ToString.ToUpper = "RETAILIO" Then
+                        ElseIf tp.ToUpper = "RETAILIO" Then
                             LessPerPanel_Retailio.Visible = IsCloudSaleUnit
                             RetailioSettings()
-                        ElseIf tp.ToString.ToUpper = "ZOMEDS" Then
+                        ElseIf tp.ToUpper = "ZOMEDS" Then
                             ZomedsSettings()
-                        ElseIf tp.ToString.ToUpper = "OG" Then
+                        ElseIf tp.ToUpper = "OG" Then
                             OGSettings()
-                        ElseIf tp.ToString.ToUpper = "PHR" Then
+                        ElseIf tp.ToUpper = "PHR" Then
                             PHRSettings()
-                        ElseIf tp.ToString.ToUpper = "MEDIB" Then
+                        ElseIf tp.ToUpper = "MEDIB" Then
                             MEDIBSettings()
-                        ElseIf tp.ToString.ToUpper = "WN" Then
+                        ElseIf tp.ToUpper = "WN" Then
                             lessPerPanel_WN.Visible = IsCloudSaleUnit
                             WantedNote()
-                        ElseIf tp.ToString.ToUpper = "MEDSMART" Then
+                        ElseIf tp.ToUpper = "MEDSMART" Then
                             MedsMartSettings()
-                        ElseIf tp.ToString.ToUpper = "PROMPT" Then
+                        ElseIf tp.ToUpper = "PROMPT" Then
                             PROMPT()
-                        ElseIf tp.ToString.ToUpper = "KEIMD" Then
+                        ElseIf tp.ToUpper = "KEIMD" Then
                             KeimedSettings()
 
-                        ElseIf tp.ToString.ToUpper = "MEDLEY" Then
+                        ElseIf tp.ToUpper = "MEDLEY" Then
                             MedleySettings()
 
                         End If
@@ -276,7 +276,7 @@ Partial Public Class frmExportData
                     lCanSync = True
 
                 Catch ex As Exception
-                    CreateTextFile("Errlog_" + tp.ToString + ".txt", ex.Message)
+                    CreateTextFile("Errlog_" + tp + ".txt", ex.Message)
                 End Try
             Next
         End If
@@ -362,7 +362,7 @@ Partial Public Class frmExportData
             ' while mOutStandingNo itself keeps 7 until the next read. In this mode lErrMessage is
             ' not written.
             File.WriteAllText(lFolderPath + "WNOutStanding.txt", IIf(mOutStandingNo >= 7, 1, mOutStandingNo))
-        ElseIf Path.GetDirectoryName(lFileName).ToLower() <> lFolderPath.ToString.ToLower() And Path.GetDirectoryName(lFileName).ToLower.Trim <> "" Then
+        ElseIf Path.GetDirectoryName(lFileName).ToLower() <> lFolderPath.ToLower() And Path.GetDirectoryName(lFileName).ToLower.Trim <> "" Then
             File.WriteAllText(lFileName, lErrMessage)
         Else
             File.WriteAllText(lFolderPath + lFileName, lErrMessage)

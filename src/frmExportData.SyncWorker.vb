@@ -22,13 +22,13 @@ Partial Public Class frmExportData
         ' The FIFO scheme refresh is skipped for the listed trade names, when mLaptopSettings
         ' contains #LIT, or when mScmFromItMst is Y.
         If Strings.Left(mTradename, 7) <> "CYNODEX" And mTradename <> "CYNOREX" And mTradename <> "DORSANIX" And Not mLaptopSettings.Contains("#LIT") And mScmFromItMst <> "Y" Then
-            If gUserType.ToString.ToUpper = "UPDSCM" Then TimerAPI.Interval = mInterval
+            If gUserType.ToUpper = "UPDSCM" Then TimerAPI.Interval = mInterval
             ' mAdminDbName is reset and reloaded inside the loop below. At this point it still
             ' holds the value from the last platform read on the previous run.
             If mAdminDbName = "" Then UpdateFifoScmInItem()
         End If
         ' In UPDSCM mode only the scheme refresh above runs, and nothing is uploaded.
-        If gUserType.ToString.ToUpper = "UPDSCM" Then
+        If gUserType.ToUpper = "UPDSCM" Then
         Else
             For Each strTP As String In arr
                 ' These values are reassigned for every platform. The Retailio path gets the
@@ -43,7 +43,7 @@ Partial Public Class frmExportData
                 mStockLessPer = 0
                 Try
                     ' FTP entries in the list are ignored here.
-                    If strTP.ToString.ToUpper = "FTP" Then
+                    If strTP.ToUpper = "FTP" Then
                         Continue For
                     End If
                     ' ZOMEDS has several settings rows (ZOMEDSInventory, ZOMEDSCustomer,
@@ -73,26 +73,26 @@ Partial Public Class frmExportData
                             ' MapBy equal to Y, after trimming and ignoring case, sets the
                             ' platform's isErr flag, and any other value clears it. The flag is
                             ' only touched when a settings row exists.
-                            If strTP.ToUpper = "AIOCD" Then isErrAIOCD = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
-                            If strTP.ToUpper = "OG" Then isErrOG = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
-                            If strTP.ToUpper = "WN" Then isErrWN = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
+                            If strTP.ToUpper = "AIOCD" Then isErrAIOCD = (dr("MapBy").ToString.Trim.ToUpper = "Y")
+                            If strTP.ToUpper = "OG" Then isErrOG = (dr("MapBy").ToString.Trim.ToUpper = "Y")
+                            If strTP.ToUpper = "WN" Then isErrWN = (dr("MapBy").ToString.Trim.ToUpper = "Y")
                             If strTP.ToUpper = "RETAILIO" Then
                                 ' The Retailio endpoint is the AuthToken value followed by the
                                 ' fixed path, for example a host plus
                                 ' /api/integrations/distributor-integration/updateData?type=.
                                 mUrlRetailio = dr("AuthToken").ToString & mUrlRetailio
-                                isErrRetailio = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
+                                isErrRetailio = (dr("MapBy").ToString.Trim.ToUpper = "Y")
                             End If
                             If strTP.ToUpper = "PHR" Then
                                 mUrlPHR = dr("Token").ToString
                                 mAuth = dr("AuthToken").ToString
-                                isErrPHR = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
+                                isErrPHR = (dr("MapBy").ToString.Trim.ToUpper = "Y")
                             End If
                             If strTP.ToUpper = "MEDIB" Then
                                 mUrlMEDIB = dr("WebSync").ToString
                                 mToken = dr("Token").ToString
                                 mAuth = dr("AuthToken").ToString
-                                isErrMedib = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
+                                isErrMedib = (dr("MapBy").ToString.Trim.ToUpper = "Y")
                             End If
                             If strTP.ToUpper = "ZOMEDS" Then
                                 ' Each ZOMEDS row supplies one endpoint, chosen by its exact
@@ -100,10 +100,10 @@ Partial Public Class frmExportData
                                 If dr("TPname") = "ZOMEDSInventory" Then mUrlZomedsItem = dr("AuthToken").ToString
                                 If dr("TPname") = "ZOMEDSCustomer" Then mUrlZomedsCust = dr("AuthToken").ToString
                                 If dr("TPname") = "ZOMEDSDuelist" Then mUrlZomedsDueList = dr("AuthToken").ToString
-                                isErrZomed = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
+                                isErrZomed = (dr("MapBy").ToString.Trim.ToUpper = "Y")
                             End If
                             If strTP.ToUpper = "MEDSMART" Then
-                                isErrMedSmart = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
+                                isErrMedSmart = (dr("MapBy").ToString.Trim.ToUpper = "Y")
                                 ' These columns hold MEDSMART's rate settings. CInt throws on a
                                 ' blank or non-numeric value, and that ends the run through the
                                 ' Catch.
@@ -113,11 +113,11 @@ Partial Public Class frmExportData
                             End If
                             If strTP.ToUpper = "PROMPT" Then
                                 mUrlPROMPT = dr("WebSync").ToString
-                                isErrPrompt = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
+                                isErrPrompt = (dr("MapBy").ToString.Trim.ToUpper = "Y")
                             End If
-                            If strTP.ToUpper = "KEIMD" Then isErrKEI = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
+                            If strTP.ToUpper = "KEIMD" Then isErrKEI = (dr("MapBy").ToString.Trim.ToUpper = "Y")
                             ' MEDLEY's MapBy sets isErrMedley, the flag its sync subs read.
-                            If strTP.ToUpper = "MEDLEY" Then isErrMedley = IIf(dr("MapBy").ToString.Trim.ToUpper = "Y", True, False)
+                            If strTP.ToUpper = "MEDLEY" Then isErrMedley = (dr("MapBy").ToString.Trim.ToUpper = "Y")
                         End While
                         dr.Close()
                     Else
