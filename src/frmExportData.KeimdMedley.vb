@@ -398,7 +398,6 @@ Partial Public Class frmExportData
         Dim dt As New DataTable
         Dim mResIds As List(Of String)
         Dim mResIdstr As String
-        Dim mResQtystr As String
         Dim mTotalCount As Integer
         Dim mTotalFetches As Integer
         Dim mFetchCount As Integer
@@ -407,21 +406,16 @@ Partial Public Class frmExportData
         Dim mWhere As String
         Dim mPrefix As String
         Dim mTempTableName As String
-        Dim mUnlinkedItemRates As String
-        Dim mPUnlinkedItemRates As String
 
         mTotalCount = 0
         mTotalFetches = 0
         mFetchCount = 30000
         mCode = 0
         mQry = ""
-        mResQtystr = ""
         mResIdstr = ""
         mPrefix = "MEDLEY"
         mTempTableName = "zzTmp" & mPrefix & "Item"
         mWhere = ""
-        mUnlinkedItemRates = ""
-        mPUnlinkedItemRates = ""
         mResIds = Nothing
         TimerAPI.Interval = mInterval
 

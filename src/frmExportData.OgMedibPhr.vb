@@ -138,14 +138,14 @@ Partial Public Class frmExportData
         Dim mPendingOrdersDT As New DataTable
         Dim cycles, readrows, p As Integer
         Dim offVal As Long
-        Dim SalesString3, TmpJsonStr, mTableName As String
+        Dim mSql, TmpJsonStr, mTableName As String
         Dim SuccessFlg As Boolean
 
         Dim rowCnt As Integer = 0
         cycles = 0
         readrows = 500
         offVal = 0
-        SalesString3 = ""
+        mSql = ""
         TmpJsonStr = ""
         mTableName = "zzTmpOGOutStanding"
         Dim mModuleName As String = "OG"
@@ -183,7 +183,7 @@ Partial Public Class frmExportData
             If gFromAccess = False Then
                 ' srno gives every staged row a single increasing number in due-date order, and
                 ' that number is the paging key.
-                SalesString3 = "select Row_Number() Over (Order By bi.DueDate ) As srno,case when s1.GSTvno is null or s1.GSTVno ='' then (convert(varchar,bi.Vno)+bi.Vtype) else s1.GSTVno End as InvoiceNo, " & _
+                mSql = "select Row_Number() Over (Order By bi.DueDate ) As srno,case when s1.GSTvno is null or s1.GSTVno ='' then (convert(varchar,bi.Vno)+bi.Vtype) else s1.GSTVno End as InvoiceNo, " & _
                mStkID & " as StockistID,bi.acno as ERPChemistID ,case when po.OrdType='OG' then 1 else 0 End as isOgInvoice,replace(convert(nvarchar,isnull(bi.Vdt,''),106),' ','-') as InvoiceDate,case when po.OrdType='OG' then isnull(po.CustOrdNo,'') else NULL end as OrderID  " & _
                ",1 as [Status],replace(convert(nvarchar,isnull(bi.Vdt,''),106),' ','-') as CreatedOn  ," & _
                mStkID & " as CreatedBy,isnull(Po.Remarks,'') as [Remark],convert(decimal(18,2),isnull(s1.Amt,0) + isnull(s1.disamtit,0))  as [TotalAmount]," & _
@@ -193,12 +193,12 @@ Partial Public Class frmExportData
               "left join PorderCount po with(nolock) on (s1.OrdNo=convert(nvarchar,po.OrdNo) )  where bi.slcd='CL' and bi.OSAmtTPSync = -999 order by bi.DueDate asc "
             End If
 
-            gda.InsertUpdateDeleteRecord(SalesString3, 0)
+            gda.InsertUpdateDeleteRecord(mSql, 0)
             BackgroundWorker1.ReportProgress(cycles)
             For p = 1 To cycles
                 BackgroundWorker1.ReportProgress((100 / cycles) * p)
-                SalesString3 = "select top " & readrows & " * from " & mTableName & " where srno > " & offVal & " order by srno"
-                mPendingOrdersDT = gda.ExecuteDataTable(SalesString3)
+                mSql = "select top " & readrows & " * from " & mTableName & " where srno > " & offVal & " order by srno"
+                mPendingOrdersDT = gda.ExecuteDataTable(mSql)
                 If mPendingOrdersDT Is Nothing = False Then
                     offVal = mPendingOrdersDT.Rows(mPendingOrdersDT.Rows.Count - 1)("srno")
                     ' srno is removed before serializing, so it is not part of the posted JSON.

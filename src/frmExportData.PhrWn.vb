@@ -91,17 +91,15 @@ Partial Public Class frmExportData
     End Sub
     Private Sub SyncProduct_PHR(ByVal lUrl As String)
         Dim dt_Item As New DataTable, obj_JToken As Newtonsoft.Json.Linq.JToken
-        Dim sqlstr, ItemList As String, TotalLoop, RecordLimit, iBuff As Integer, MaxItemCode As Long
+        Dim sqlstr As String, TotalLoop, RecordLimit, iBuff As Integer, MaxItemCode As Long
         Dim TotalRecords As Integer = 0
-        Dim prefix, where_2, packCol, Locked, CasePack As String
+        Dim where_2, packCol, Locked, CasePack As String
         TotalLoop = 0
         RecordLimit = 80000
         MaxItemCode = 0
-        ItemList = ""
         Dim lTab As String, ztable As String
         lTab = "PHR"
         ztable = "zzTmp" + lTab + "Item"
-        prefix = ""
         CasePack = ""
         packCol = ""
         Locked = ""
@@ -308,7 +306,6 @@ Partial Public Class frmExportData
         Dim lTab As String, ztable As String
         lTab = "PHR"
         ztable = "zzTmp" + lTab + "Outs"
-        Dim lockStr As String = ""
         obj_JToken = Nothing
         TimerAPI.Interval = mInterval
         Try
@@ -380,7 +377,7 @@ Partial Public Class frmExportData
         End Try
     End Sub
     Private Sub GETClientInfo_WantedNote(ByVal lURl As String)
-        Dim retMst As String = "", obj_JToken_wn As Newtonsoft.Json.Linq.JObject
+        Dim obj_JToken_wn As Newtonsoft.Json.Linq.JObject
         Dim rid As String = ""
         ' mToken goes out as client_id and mAuth as client_secret, with grant_type password.
         ' Values are escaped for the query string.

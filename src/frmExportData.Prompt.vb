@@ -475,7 +475,7 @@ Partial Public Class frmExportData
 
                     mJsonStr = JsonConvert.SerializeObject(dt)
                     list = (From d In dt Select d.Field(Of String)("UserCode")).ToList()
-                    mSmanCode = String.Join(",", (From d In list Select d).ToArray())
+                    mSmanCode = String.Join(",", list.ToArray())
                     mTopCode = dt.Rows(dt.Rows.Count - 1).Item("UserCode").ToString
                     mStrResponse = PostRequest(lUrl & lParameters, mJsonStr, "PROMPT")
 

@@ -22,7 +22,7 @@ Partial Public Class frmExportData
     Private Sub SyncOutStanding_PROMPT(lUrl As String)
 
         Dim dt As New DataTable
-        Dim itemc As List(Of String)
+        Dim lCustCodes As List(Of String)
 
         Dim rowId As Integer
         Dim rowCount As Integer
@@ -40,7 +40,7 @@ Partial Public Class frmExportData
         lstr = ""
 
         urlQstr = String.Format("?Username={0}&Userkey={1}", mUserID, mToken)
-        itemc = Nothing
+        lCustCodes = Nothing
 
         TimerAPI.Interval = mInterval
 
@@ -110,9 +110,9 @@ Partial Public Class frmExportData
                 If dt.Rows.Count > 0 Then
 
                     mJsonStr = JsonConvert.SerializeObject(dt)
-                    itemc = dt.AsEnumerable().Select(Function(r) r.Field(Of String)("CustomerCode")).ToList
+                    lCustCodes = dt.AsEnumerable().Select(Function(r) r.Field(Of String)("CustomerCode")).ToList
                     ' The comma-joined codes become the IN list of the update below.
-                    sqlstr = String.Join(",", (From n In itemc Select n).ToArray)
+                    sqlstr = String.Join(",", lCustCodes.ToArray)
 
                     lastJobId = CLng(dt.Rows(dt.Rows.Count - 1)("CustomerCode").ToString)
                     mStrResponse = PostRequest(lUrl & urlQstr, mJsonStr, "PROMPT")
@@ -226,7 +226,7 @@ Partial Public Class frmExportData
 
                     mJsonStr = JsonConvert.SerializeObject(dt)
                     itemc = dt.AsEnumerable().Select(Function(r) r.Field(Of String)("ProductCode")).ToList
-                    sqlstr = String.Join(",", (From n In itemc Select n).ToArray)
+                    sqlstr = String.Join(",", itemc.ToArray)
 
                     lastJobId = CLng(dt.Rows(dt.Rows.Count - 1)("ProductCode").ToString)
                     mStrResponse = PostRequest(lUrlScheme & urlQstr, mJsonStr, "PROMPT")
@@ -263,9 +263,7 @@ Partial Public Class frmExportData
     Private Sub SyncOutStanding_KEIMD(lUrl As String)
 
         Dim dt As New DataTable
-        Dim itemc As List(Of Integer)
-        Dim customerlist As JToken
-        Dim vmessage As String
+        Dim lCustCodes As List(Of Integer)
 
 
         Dim rowId As Integer
@@ -276,16 +274,13 @@ Partial Public Class frmExportData
         Dim sqlstr As String = ""
         Dim platform As String = "KEIMD"
         Dim outsTable As String = "zzTmp" & platform & "Outs"
-        Dim CustomerRegistered As String = ""
 
         rowCount = 0
         rowId = 0
         recCount = 1000
         lastJobId = 0
         lstr = ""
-        vmessage = ""
-        customerlist = Nothing
-        itemc = Nothing
+        lCustCodes = Nothing
         TimerAPI.Interval = mInterval
 
         Try
@@ -362,8 +357,8 @@ Partial Public Class frmExportData
                     mJsonStr = JsonConvert.SerializeObject(dt)
                     ' Field(Of Integer) needs Custid to come back as Int32. Any other column type
                     ' throws and ends up in the catch below.
-                    itemc = dt.AsEnumerable().Select(Function(r) r.Field(Of Integer)("Custid")).ToList
-                    sqlstr = String.Join(",", (From n In itemc Select s = n.ToString).ToArray)
+                    lCustCodes = dt.AsEnumerable().Select(Function(r) r.Field(Of Integer)("Custid")).ToList
+                    sqlstr = String.Join(",", (From n In lCustCodes Select s = n.ToString).ToArray)
 
                     lastJobId = CLng(dt.Rows(dt.Rows.Count - 1)("Custid").ToString)
                     mStrResponse = PostRequest(lUrl, mJsonStr, "KEIMD")
@@ -414,7 +409,6 @@ Partial Public Class frmExportData
         Dim recCount As Integer
         Dim lastJobId As Long
         Dim platform, itemTable As String
-        Dim stritemid As String
         Dim lstr As String
         Dim sqlstr, cQueryItemExcept, packType, folderid_filter, ColorStr As String
         Dim lNolock As String
@@ -426,7 +420,6 @@ Partial Public Class frmExportData
         lastJobId = 0
         platform = "KEI"
         itemTable = "zzTmp" & platform & "Item"
-        stritemid = ""
         cQueryItemExcept = ""
         folderid_filter = ""
         ColorStr = ""

@@ -247,10 +247,8 @@ Partial Public Class frmExportData
     Function methodRequestGet(lurl As String, Optional reqString As String = "",
                               Optional Utype As String = "", Optional lReqMethod As String = "GET") As String
         mStatusCode = 0
-        Dim encoding As ASCIIEncoding = New ASCIIEncoding()
         Try
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
-            Dim postReqData As Byte() = encoding.GetBytes(reqString)
             Dim postreq As HttpWebRequest = CType(WebRequest.Create(lurl), HttpWebRequest)
 
             postreq.Method = lReqMethod

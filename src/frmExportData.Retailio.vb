@@ -175,7 +175,6 @@ Partial Public Class frmExportData
     ''' marked as sent, so every run posts the full open list.
     ''' </summary>
     Private Sub SyncDueList_RETAILIO(lUrlDueList As String)
-        Dim mTableName, lCondition As String
         Dim mPageSize As Integer
         Dim dt As New DataTable
         Dim lTotalPages As Integer
@@ -187,8 +186,6 @@ Partial Public Class frmExportData
         mPageSize = 200
         mPageNo = 0
         lSql = ""
-        mTableName = ""
-        lCondition = ""
         Dim mCaption As String
         Dim lNolock As String = ""
         mCaption = "RETAILIO"
@@ -269,12 +266,12 @@ Partial Public Class frmExportData
     Private Sub SyncOutStanding_RETAILIO(lUrlOutStanding As String)
         Dim lSql, lNolock As String
         Dim recs As OleDbDataReader
-        Dim prev, main As Boolean
+        Dim lHasDocuments As Boolean
         Dim mCustList As String
         Dim mPageSize As Integer
         Dim mCrntBills, mCustCode As String
         Dim dt As New DataTable
-        Dim dq As New DataTable
+        Dim dtCreditNotes As New DataTable
         Dim pg As Integer
         Dim mJsonStr1, mCrntNotes As String
         Dim mQty As Integer = 0
@@ -291,8 +288,7 @@ Partial Public Class frmExportData
         mTotalOs = ""
         mCrntBills = ""
         mCrntNotes = ""
-        main = True
-        prev = False
+        lHasDocuments = False
         TimerAPI.Interval = mInterval
         Try
             If CheckForInternetConnection() = False Then
@@ -340,7 +336,7 @@ Partial Public Class frmExportData
                     mInvQty = recs("totalOutstandingBills")
                     mCrntQty = recs("totalPendingCreditnotes")
                     mTotalOs = recs("totalOutstandingAmount")
-                    prev = False
+                    lHasDocuments = False
                     mStrsql = "select isnull(b.vtype,'') as [invPrefix],b.Vno as [invoiceNumber],case when isnull(po.OrdType,'')='" & mCaption & "' then isnull(po.CustOrdNo,'') else '' end as [ordered] " _
                         & " ,case when isnull(po.OrdType,'')='" & mCaption & "' then convert(nvarchar,isnull(po.ordno,'')) else '' end as [erpRefId]," _
                         & "replace(CONVERT(nvarchar,b.vdt,102),'.','-') as [invDate] , " _
@@ -350,7 +346,7 @@ Partial Public Class frmExportData
                         & " where b.OSAmtRETAILIO = -999 and b.Vtype in ('SB','SR','BC','RQ') and b.acno=" & mCustCode & ""
                     dt = gda.ExecuteDataTable(mStrsql)
                     If dt.Rows.Count > 0 Then
-                        prev = True
+                        lHasDocuments = True
                         mJsonStr1 = JsonConvert.SerializeObject(dt)
                         mCrntBills = ",""" & "currentOutstanding" & """: " & mJsonStr1
                     End If
@@ -361,17 +357,17 @@ Partial Public Class frmExportData
                         & " left join PorderCount po with(nolock) on (po.purvno=b.vno) " _
                         & " and (po.purvdt=b.vdt) and (po.purvtype=b.vtype)" _
                         & " where b.OSAmtRETAILIO = -999 and b.Vtype in ('CN','DN') and b.acno=" & mCustCode & ""
-                    dq = gda.ExecuteDataTable(mStrsql)
-                    If dq.Rows.Count > 0 Then
-                        prev = True
-                        mJsonStr1 = JsonConvert.SerializeObject(dq)
+                    dtCreditNotes = gda.ExecuteDataTable(mStrsql)
+                    If dtCreditNotes.Rows.Count > 0 Then
+                        lHasDocuments = True
+                        mJsonStr1 = JsonConvert.SerializeObject(dtCreditNotes)
                         mCrntNotes = ",""" & "pendingCreditnotes" & """: " & mJsonStr1
                     End If
-                    dq.Dispose()
+                    dtCreditNotes.Dispose()
                     ' A customer with neither bills nor credit notes is left out of the payload
                     ' but still added to the list below. That customer is therefore marked as sent
                     ' when the batch succeeds.
-                    If prev = True Then
+                    If lHasDocuments = True Then
                         ' The totals are sent as quoted strings.
                         mJsonStr = mJsonStr & "{""customerCode"" :""" & mCustCode & """,""totalOutstandingBills"" :""" & mInvQty & """,""totalPendingCreditnotes"" :""" & mCrntQty & """,""totalOutstandingAmount"" :""" & mTotalOs & """"
                         mJsonStr = mJsonStr & mCrntBills & mCrntNotes & "},"

@@ -452,9 +452,6 @@ Partial Public Class frmExportData
             ' The string round-trip strips the time, giving today at midnight.
             Dim ToDate As DateTime = Convert.ToDateTime(DateTime.Now.ToString("dd-MMM-yyyy"))
             Dim filters = New String() {"*.json", "*.txt"}
-            ' Worked example: 5,242,880 bytes formats as "5.00 MB (5242880 bytes)".
-            Dim BytesSize As Long = Directory.GetFiles(path, "*", SearchOption.AllDirectories).Sum(Function(fileName) New FileInfo(fileName).Length)
-            Dim DirSize As String = String.Format("{0:0.00 MB} ({1} bytes)", BytesSize / Math.Pow(1024, 2), BytesSize)
             For Each filter As String In filters
                 FileList.AddRange(Directory.GetFiles(path, "*" + filter, SearchOption.AllDirectories).ToList())
             Next

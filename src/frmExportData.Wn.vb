@@ -24,7 +24,6 @@ Partial Public Class frmExportData
         Dim syncID As String
         Dim lHttpPostUrl As String
         Dim tMrp As String
-        Dim mFilter As String
         Dim TDstr As String
         Dim fromDB As String
         Dim itemList As List(Of String)
@@ -39,7 +38,6 @@ Partial Public Class frmExportData
         Dim sync As String = "WN"
         Dim tblName As String = "zzTmp" & sync & "Item"
         syncID = ""
-        mFilter = ""
         fromDB = ""
         itemList = Nothing
         ' The posting path is the user ID, with mWNAccessToken passed as access_token.

@@ -13,7 +13,6 @@ Partial Public Class frmExportData
         Dim mLastAcNo As Long
         Dim mStrCustCode As String
         Dim numberOfLoops As Integer = 0
-        Dim mDateFormat As String
         mRowsCount = 0
         intLastRecCount = 2000
         mLastAcNo = 0
@@ -24,8 +23,6 @@ Partial Public Class frmExportData
         'Build URL parameters with access token
         Dim urlParameters As String = String.Format("{0}?access_token={1}", mUserID, mWNAccessToken)
 
-        'Default date format for WN 
-        mDateFormat = "yyyy-mm-dd"
         TimerAPI.Interval = mInterval
 
         CreateTextFile("WNOutStanding.txt", mOutStandingNo, True)
@@ -178,7 +175,6 @@ Partial Public Class frmExportData
         Dim mTableName As String = "zzTmp" & mOutlet & "Item"
 
 
-        Dim mZeroOutQuery As String = ""
         Dim strFilePath As String = ""
         Dim strFilePathItem As String = ""
         Dim strFilePathPrice As String = ""
