@@ -62,24 +62,32 @@ Public Module StandIn
     End Function
 
     Private ReadOnly mUiWork As New Concurrent.BlockingCollection(Of Action)
-    Private mUiThread As Thread
 
     ''' <summary>
-    ''' Shows a new form on the tests' one UI thread (an STA thread with WinForms' synchronization
-    ''' context, as the program's), runs the test's steps on it and disposes it; a message box is
-    ''' recorded in Messages and closed.
+    ''' Starts the tests' one UI thread (an STA thread with WinForms' synchronization context, as the
+    ''' program's) when a test first calls on StandIn, before it touches a control: Mono posts every
+    ''' worker's completion to the thread that first made that context. The thread reads the queue
+    ''' through a local, since it may not touch StandIn until this initializer ends.
+    ''' </summary>
+    Sub New()
+        Dim lUiWork = mUiWork, lReady As New ManualResetEvent(False)
+        Dim lUiThread As New Thread(Sub()
+                                        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+                                        lReady.Set()
+                                        For Each lWork As Action In lUiWork.GetConsumingEnumerable()
+                                            lWork()
+                                        Next
+                                    End Sub) With {.IsBackground = True}
+        lUiThread.SetApartmentState(ApartmentState.STA)
+        lUiThread.Start()
+        lReady.WaitOne()
+    End Sub
+
+    ''' <summary>
+    ''' Shows a new form on the tests' one UI thread, runs the test's steps on it and disposes it; a
+    ''' message box is recorded in Messages and closed.
     ''' </summary>
     Public Sub WithForm(ByVal lSteps As Action(Of frmExportData))
-        If mUiThread Is Nothing Then
-            mUiThread = New Thread(Sub()
-                                       SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
-                                       For Each lWork As Action In mUiWork.GetConsumingEnumerable()
-                                           lWork()
-                                       Next
-                                   End Sub) With {.IsBackground = True}
-            mUiThread.SetApartmentState(ApartmentState.STA)
-            mUiThread.Start()
-        End If
         Dim lError As Exception = Nothing
         Dim lDone As New ManualResetEvent(False)
         mUiWork.Add(Sub()
